@@ -824,7 +824,7 @@ Public Class GestoreClassi
             ' Registers the archive server, user and password with m_cred under
             ' m_domini.ArchivioOP.
             m_cred.AggiungiCredenziali(m_domini.ArchivioOP, _
-                                       m_credcrypt.Server(BradeNor.GestioneDati.Fissi.CredenzialiCriptate.e_server.e_archivioop), _
+                                       m_credcrypt.FTP(BradeNor.GestioneDati.Fissi.CredenzialiCriptate.e_server.e_archivioop), _
                                        m_credcrypt.User(BradeNor.GestioneDati.Fissi.CredenzialiCriptate.e_server.e_archivioop), _
                                        m_credcrypt.Pass(BradeNor.GestioneDati.Fissi.CredenzialiCriptate.e_server.e_archivioop))
         Catch ex As Exception

@@ -381,7 +381,7 @@ Partial Public Class Layout3
                 ' Servizio picks the letter: 0 is A and 8 is I. Any other value throws here before
                 ' anything plays, and the error is logged.
                 Dim lettere() As String = {"A", "B", "C", "D", "E", "F", "G", "H", "I"}
-                Dim n_itemcorrente As Integer = _numeri.Item(0)
+                _numeri.Item(0)
                 Dim percorso_suono_magg As String = Generale.p_gestore.Percorsi.Audio2 + "suoni\" + Generale.p_gestore.GestioneSlide.Suoni.Suono + ".wav"
                 ' Val drops leading zeros, so ticket "007" plays 7.wav. Text that does not start
                 ' with a digit gives 0.wav.

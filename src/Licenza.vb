@@ -73,7 +73,7 @@ Public Class Licenza
             Select Case _risultato
                 Case InserisciLicenza.e_risultati.e_conferma
                     Generale.p_gestore.Imp.AggiornaSeriale(_form.Seriale)
-                Case InserisciLicenza.e_risultati.e_chiusura
+                Case InserisciLicenza.e_risultati.e_esci
                     Generale.p_gestore.Chiusura()
             End Select
         Catch ex As Exception

@@ -20,8 +20,8 @@ Public Class AnimazioneMeteo
 
     Dim attesa As DispatcherTimer
     Dim delay As DispatcherTimer
-    Private m_meteo As Meteo
-    Private m_video As Video
+    Private m_meteo As GestoreContenutiEsterni.Meteo
+    Private m_video As GestoreContenutiEsterni.Video
     Private WithEvents bgworker As New System.ComponentModel.BackgroundWorker
     ''' <summary>
     ''' Phase index. It starts at 0 and is only ever incremented, by the Fine methods.
@@ -66,10 +66,10 @@ Public Class AnimazioneMeteo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
-            m_video = New Video
+            m_video = New GestoreContenutiEsterni.Video
 
             Dim playList As String = p_gestore.Percorsi.Movies + p_gestore.FileVideo.Meteo
-            m_video.CaricaVideo(playList, Video.e_contenuto.e_meteo)
+            m_video.CaricaVideo(playList, GestoreContenutiEsterni.Video.e_contenuto.e_meteo)
 
         Catch ex As Exception
             Dim errore As New Comunicazione.Errori
@@ -128,7 +128,7 @@ Public Class AnimazioneMeteo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
-            m_meteo = New Meteo
+            m_meteo = New GestoreContenutiEsterni.Meteo
 
             ''creo dei delay per scorrere
             delay = New DispatcherTimer
@@ -284,7 +284,7 @@ Public Class AnimazioneMeteo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
-            m_meteo = New Meteo
+            m_meteo = New GestoreContenutiEsterni.Meteo
 
             ''creo dei delay per scorrere
             delay = New DispatcherTimer

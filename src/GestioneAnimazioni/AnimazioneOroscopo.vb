@@ -15,8 +15,8 @@ Public Class AnimazioneOroscopo
 
     Dim attesa As DispatcherTimer
     Dim delay As DispatcherTimer
-    Private m_oroscopo As Oroscopo
-    Private m_video As Video
+    Private m_oroscopo As GestoreContenutiEsterni.Oroscopo
+    Private m_video As GestoreContenutiEsterni.Video
     Private WithEvents bgworker As New System.ComponentModel.BackgroundWorker
     Dim m_fase As Byte
 
@@ -53,9 +53,9 @@ Public Class AnimazioneOroscopo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
-            m_video = New Video
+            m_video = New GestoreContenutiEsterni.Video
             Dim playList As String = p_gestore.Percorsi.Movies + p_gestore.FileVideo.Oroscopo
-            m_video.CaricaVideo(playList, Video.e_contenuto.e_oroscopo)
+            m_video.CaricaVideo(playList, GestoreContenutiEsterni.Video.e_contenuto.e_oroscopo)
 
         Catch ex As Exception
             Dim errore As New Comunicazione.Errori
@@ -112,7 +112,7 @@ Public Class AnimazioneOroscopo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
-            m_oroscopo = New Oroscopo
+            m_oroscopo = New GestoreContenutiEsterni.Oroscopo
 
             ''creo dei delay per scorrere
             delay = New DispatcherTimer

@@ -10,7 +10,7 @@ Public Class AnimazioneVideo
 
     Private m_nomeclasse As String = System.Reflection.MethodBase.GetCurrentMethod().ReflectedType.FullName
 
-    Private m_video As Video
+    Private m_video As GestoreContenutiEsterni.Video
     Private m_source As String
     Dim m_fase As Byte
 
@@ -53,13 +53,13 @@ Public Class AnimazioneVideo
 
         Try
 
-            m_video = New Video
+            m_video = New GestoreContenutiEsterni.Video
 
             ' For _source "promo" this gives the base directory plus "VideoP\promo.wmv". Only .wmv
             ' files are looked up.
             Dim playList As String = p_gestore.Percorsi.Video + m_source + ".wmv"
 
-            m_video.CaricaVideo(playList, Video.e_contenuto.e_generico)
+            m_video.CaricaVideo(playList, GestoreContenutiEsterni.Video.e_contenuto.e_generico)
 
         Catch ex As Exception
             Dim errore As New Comunicazione.Errori
