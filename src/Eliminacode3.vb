@@ -42,6 +42,7 @@ Public Class Eliminacode3
             ' The handler is attached before connecting, so a message that arrives at once is
             ' not lost.
             AddHandler m_client_ricevi.ev_ricevi, AddressOf Ricevi
+            AddHandler m_client_ricevi.ev_errore, AddressOf ErroreSocket
 
             m_client_ricevi.Connetti()
         Catch ex As Exception

@@ -960,6 +960,11 @@ Public Class GestoreClassi
             End If
             m_eliminacode2 = Nothing
 
+            If Not m_eliminacode3 Is Nothing Then
+                m_eliminacode3.Dispose()
+            End If
+            m_eliminacode3 = Nothing
+
             If Not m_timer_rss Is Nothing Then
                 m_timer_rss.Stop()
                 ' The tick handler is removed and the timer stopped, so the 30-minute refresh

@@ -48,6 +48,7 @@ Public Class Layout4
                 Dim mylogo As String = "pack://application:,,,/immagini/logoiopromo.png"
                 pagina_rss.CambiaLogo(mylogo)
             End If
+            fraRSS.Navigate(pagina_rss)
 
 
         Catch ex As Exception
@@ -87,6 +88,7 @@ Public Class Layout4
             'controlli
             m_aggiorna3 = New Aggiorna3
             m_aggiorna3.Wrap = Me.wrpNumeri
+            ImpostaStili(_visualizza_rss)
 
         Catch ex As Exception
             Dim gestore_errori As New BradeNor.Comunicazione.Errori
@@ -118,13 +120,13 @@ Public Class Layout4
             End If
 
 
-            ' Late-bound: each child must expose Style and Children, with the number WrapPanel at
-            ' 0 and the desk WrapPanel at 1.
+            ' Late-bound: each child must expose Style and Children, with the Rectangle at 0, the
+            ' number WrapPanel at 1 and the desk WrapPanel at 2, as Aggiorna3 fills them.
             For Each grid As Object In wrpNumeri.Children
                 grid.Style = _
                     System.Windows.Application.Current.FindResource("GridContenitore" & nome_stile)
 
-                Dim contenitore As WrapPanel = grid.Children.Item(0)
+                Dim contenitore As WrapPanel = grid.Children.Item(1)
                 contenitore.Style = _
                     System.Windows.Application.Current.FindResource("WrapPanelContenitorenumero" & nome_stile)
                 Dim numero As TextBlock = contenitore.Children.Item(0)
@@ -132,7 +134,7 @@ Public Class Layout4
                     System.Windows.Application.Current.FindResource("TextBlockNumero" & nome_stile)
 
                 'testo cassa
-                Dim contenitore_cassa As WrapPanel = grid.Children.Item(1)
+                Dim contenitore_cassa As WrapPanel = grid.Children.Item(2)
                 contenitore_cassa.Style = _
                     System.Windows.Application.Current.FindResource("WrapPanelContenitoreScritta" & nome_stile)
                 Dim testo_cassa As TextBlock = contenitore_cassa.Children.Item(0)
@@ -190,9 +192,9 @@ Public Class Layout4
 
         Try
             If Not Generale.p_gestore.GestioneSlide Is Nothing Then
-                ' Percorsi.Audio must end with a path separator, since "suoni\" is appended
-                ' directly.
-                Dim myaudio As String = Generale.p_gestore.Percorsi.Audio & _
+                ' Percorsi.Audio2, the pack fetched for layouts 2 and 3, must end with a path
+                ' separator, since "suoni\" is appended directly.
+                Dim myaudio As String = Generale.p_gestore.Percorsi.Audio2 & _
                                         "suoni\" & Generale.p_gestore.GestioneSlide.Suoni.Suono & _
                                         ".wav"
 

@@ -128,7 +128,7 @@ Public Class Layout5
             nuvola.Larghezza = m_larghezza
             fraSlide.Navigate(nuvola)
 
-            Dim rss As RSS = fraRSS.Content
+            Dim rss As RSS2 = fraRSS.Content
             If Not (rss Is Nothing) Then
                 rss.Dispose()
             End If
