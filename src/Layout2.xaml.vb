@@ -133,6 +133,7 @@ Public Class Layout2
             k = CType(p_gestore.GestInterfacce.CreaPagina(BradeNor.GestoreInterfacce.e_interfaccia.e_nuvola), Nuvola)
             k.Altezza = m_altezza
             k.Larghezza = m_larghezza
+            k.AdattaGrandezza()
             fraSlide.Navigate(k)
             'qui distruggo la pagina dell'RSS
             Dim p As RSS = CType(fraRSS.Content, RSS)

@@ -46,6 +46,7 @@ Partial Public Class Layout3
             slide.Altezza = m_altezza
             slide.Larghezza = m_larghezza
             slide.AdattaGrandezza()
+            slide.AdattaGrandezza()
             slide.ClearSlide()
             Me.fraSlide.Height = m_altezza
             Me.fraSlide.Width = m_larghezza

@@ -126,6 +126,7 @@ Public Class Layout5
             Dim nuvola As Nuvola = p_gestore.GestInterfacce.CreaPagina(GestoreInterfacce.e_interfaccia.e_nuvola)
             nuvola.Altezza = m_altezza
             nuvola.Larghezza = m_larghezza
+            nuvola.AdattaGrandezza()
             fraSlide.Navigate(nuvola)
 
             Dim rss As RSS2 = fraRSS.Content

@@ -117,27 +117,20 @@ Partial Public Class News
 
     Sub New()
         InitializeComponent()
+        HideScriptErrors(webBro, True)
     End Sub
 
     ''' <summary>
-    ''' Sets the Silent property on the COM browser behind a WPF WebBrowser by late binding. It
-    ''' returns quietly when the field or its value is absent.
+    ''' Hides the script error dialogs of the page's WinForms WebBrowser.
     ''' </summary>
-    Public Sub HideScriptErrors(ByVal wb As System.Windows.Controls.WebBrowser, ByVal Hide As Boolean)
+    Public Sub HideScriptErrors(ByVal wb As System.Windows.Forms.WebBrowser, ByVal Hide As Boolean)
 
         Dim nome_metodo As String = System.Reflection.MethodBase.GetCurrentMethod().Name
         Dim percorso As String = m_nomeclasse + "." + nome_metodo
 
         Try
 
-            ' This is a private field looked up by name. GetField returns Nothing if the field is
-            ' not found, and that case is handled below.
-            Dim fld As System.Reflection.FieldInfo = GetType(System.Windows.Controls.WebBrowser).GetField("_axIWebBrowser2", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
-            If fld Is Nothing Then Return
-            Dim objComWebBrowser = fld.GetValue(wb)
-            If objComWebBrowser Is Nothing Then Return
-            objComWebBrowser.GetType().InvokeMember("Silent", System.Reflection.BindingFlags.SetProperty, Nothing, objComWebBrowser, _
-            New Object() {Hide})
+            wb.ScriptErrorsSuppressed = Hide
 
         Catch ex As Exception
 

@@ -318,8 +318,8 @@ Public Class AnimazioneMeteo
             'recupero il dato della zona meteo della regione
             Dim zonameteo As Byte = p_gestore.Imp.ZonaMeteo
 
-            ' Two phases, today then tomorrow, each 15 s plus 1 s, about 32 s in all. The map is
-            ' always the centre one; only the styles follow the configured zone.
+            ' Two phases, today then tomorrow, each 15 s plus 1 s, about 32 s in all. The map and
+            ' the styles follow the configured zone.
             Select Case m_fase
 
                 Case 0
@@ -327,7 +327,7 @@ Public Class AnimazioneMeteo
 
                     attesa.Interval = New TimeSpan(0, 0, 0, d)
 
-                    m_meteo.CambiaZona(Meteo.e_zona.e_centro)
+                    m_meteo.CambiaZona(zonameteo)
                     m_meteo.ApplicaStili(zonameteo, Meteo.e_giorno.e_oggi)
                     p_gestore.GestInterfacce.Meteo.Animazione(Meteo.e_animazione.e_entrata_mappa)
 

@@ -50,7 +50,7 @@ Namespace GestioneAnimazioni
                 m_sequenza = _sequenza
 
                 'Se specificata la modalità layout FULL interagisce con il RSS2
-                If p_gestore.Imp.Layout = 2 Or p_gestore.Imp.Layout = 4 Then
+                If p_gestore.Imp.Layout = 2 Or p_gestore.Imp.Layout = 3 Or p_gestore.Imp.Layout = 4 Then
                     m_rss = p_gestore.GestInterfacce.RSS2
                 Else
                     m_rss = p_gestore.GestInterfacce.RSS
@@ -184,7 +184,7 @@ Namespace GestioneAnimazioni
                 Dim ctesto2 As String = m_sequenza(avanza2)
 
                 'FONTE DEI TESTI!!!
-                If p_gestore.Imp.Layout = 2 Or p_gestore.Imp.Layout = 4 Then
+                If p_gestore.Imp.Layout = 2 Or p_gestore.Imp.Layout = 3 Or p_gestore.Imp.Layout = 4 Then
                     ' In full-screen layouts an entry is the headline, ChrW(30), then the source
                     ' in brackets with an index after "^". Example: "Headline!" & ChrW(30) &
                     ' "(Src^2)" gives fonte "fonte: Src", indexfont "2  " and headline "Headline",

@@ -111,7 +111,8 @@ Namespace GestoreContenutiEsterni
                 Dim num_fasce As Integer = (From nodi As XElement In o_xml.Descendants(XName.Get("meteo")).Elements(XName.Get("fasce")).Elements(XName.Get("time")) Select nodi).Count
                 Dim giorni() As String = {"Dom", "Lun", "Mar", "Mer", "Gio", "Ven", "Sab"}
                 For Each element As XElement In o_xml.Descendants(XName.Get("meteo")).Elements(XName.Get("citta"))
-                    ' Zone names are stored lowercased, so lookups in the list must use lowercase.
+                    ' Zone names are stored lowercased and without spaces, as the page's image names
+                    ' without "_" ("La Spezia" and la_spezia both give "laspezia").
                     ' A city without the nome attribute gives Nothing and ToLower throws.
                     Dim nome_zona As String = element.@nome
                     Dim url_icona_g1 As String = Nothing
@@ -130,7 +131,7 @@ Namespace GestoreContenutiEsterni
                             url_icona_g2 = element.Elements(XName.Get("icona")).ElementAtOrDefault(4).Value
                     End Select
                     'aggiungo la zona e il giorno
-                    m_lista_meteo.Add(nome_zona.ToLower, url_icona_g1, url_icona_g2)
+                    m_lista_meteo.Add(nome_zona.ToLower.Replace(" ", ""), url_icona_g1, url_icona_g2)
                 Next
             Catch ex As Exception
                 Dim obj As New Comunicazione.Errori

@@ -233,11 +233,9 @@ Public Class Oroscopo
             Dim x As Integer = tx.IndexOf(ricerca)
 
             If x > -1 Then
-                ' x - 1 also drops the character just before the link. For "Buona giornata <a
-                ' href..." x is 15, and the result is the 14 characters "Buona giornata". When the
-                ' text starts with the link, x - 1 is -1, Substring throws, and the catch returns
-                ' the text unchanged.
-                TrogliLink = tx.Substring(0, x - 1)
+                ' For "Buona giornata <a href..." x is 15, and the result is the 15 characters
+                ' before the link.
+                TrogliLink = tx.Substring(0, x)
             End If
 
             Return TrogliLink

@@ -44,7 +44,8 @@ Namespace GestoreContenutiEsterni
             Dim notizie() As String
 
             Try
-                'istanzio l'oggetto contente le logiche di animazione
+                'istanzio l'oggetto contente le logiche di animazione, fermando quello precedente
+                If m_animazione IsNot Nothing Then m_animazione.Dispose()
                 m_animazione = New GestioneAnimazioni.AnimazioneRSS
                 'prendo la lista delle notizie e la converto in ARRAY 
                 notizie = m_notizie.ToArray(GetType([String]))
@@ -96,9 +97,10 @@ Namespace GestoreContenutiEsterni
                         ' Vado a cercare in "Description" la stringa "<p>.*?<p>" e gliela faccio sostituire con un "";
                         descr = Text.RegularExpressions.Regex.Replace(descr, p, "")
                         descr = descr.Replace("</p>", "")
-                        ' Faccio il replace del carattere "|" con la punteggiatura 
-                        title = title.Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
-                        descr = descr.Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
+                        ' Rimuovo le scritte alla fine delle notizie, come ad esempio "| Video", "| Immagini",
+                        ' poi faccio il replace del carattere "|" con la punteggiatura
+                        title = title.Replace("| Video", "").Replace("| Immagini", "").Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
+                        descr = descr.Replace("| Video", "").Replace("| Immagini", "").Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
                         Dim nomefonte As String = m_nomefonte(_fonte)
                         Dim dataura As String = (From nodi As XElement In doc.Descendants(XName.Get("rss")).Elements(XName.Get("channel")).Elements(XName.Get("item")) Select nodi.Elements(XName.Get("pubDate"))).ElementAtOrDefault(n).Value
                         'salvo la notizia
@@ -111,19 +113,20 @@ Namespace GestoreContenutiEsterni
                         Else
                             ritorno = vbCrLf
                         End If
-                        ' Result shape: "Title - Descr <RS>(Fonte)<RS>^", where RS is Chr(30),
-                        ' which frames the source name, and "^" closes each news item.
-                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}){5}^{6}", dataura, title, ritorno, descr, nomefonte, Chr(30), "")
+                        ' Result shape: "Title - Descr <RS>(Fonte^n)", where RS is Chr(30), which
+                        ' AnimazioneRSS.Cambia1 splits on, and n is the source's index.
+                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}^{6})", dataura, title, ritorno, descr, nomefonte, Chr(30), CInt(_fonte))
                         notizia = notizia.Replace(vbLf, " ").Replace(vbTab, " ")
                         ' Triple spaces go first, then doubles, so a run of three becomes one
                         ' space.
                         notizia = notizia.Replace("   ", " ")
                         notizia = notizia.Replace("  ", " ")
                         notizia = Trim(notizia)
-                        ' Rimuovo tutte le scritte alla fine delle notizie , come ad esempio  "| Video " , "| Immagini " . 
-                        notizia = notizia.Replace("| Video", "").Replace("| Immagini", "")
                         m_notizie.Add(notizia)
                     Next
+                    ' A ticker already asked for takes the new headlines (and starts, if the first
+                    ' read had failed).
+                    If m_animazione IsNot Nothing Then InizioAnimazioneRSS()
                 End If
             Catch excp As Exception
                 Dim obj As New Comunicazione.Errori
