@@ -1,28 +1,8 @@
 Imports System.IO
-Imports System.Net
 Imports Xunit
 
 <Collection("p_gestore")>
 Public Class SincronizzazioneTest
-
-    ''' <summary>Serves the mod file (or a 404 when it is Nothing) once, as the archive's HTTP side.</summary>
-    Private Shared Function ServiHttp(ByVal contenuto As String, ByRef porta As Integer) As HttpListener
-        porta = PortaLibera()
-        Dim http As New HttpListener
-        http.Prefixes.Add("http://127.0.0.1:" & porta & "/")
-        http.Start()
-        http.BeginGetContext(Sub(ar)
-                                 Dim ctx = http.EndGetContext(ar)
-                                 If contenuto Is Nothing Then
-                                     ctx.Response.StatusCode = 404
-                                 Else
-                                     Dim dati = Text.Encoding.UTF8.GetBytes(contenuto)
-                                     ctx.Response.OutputStream.Write(dati, 0, dati.Length)
-                                 End If
-                                 ctx.Response.Close()
-                             End Sub, Nothing)
-        Return http
-    End Function
 
     Private Shared Function Gestore(ByVal nummac As Byte) As BradeNor.GestoreClassi
         Dim g = NuovoGestore()
@@ -37,11 +17,11 @@ Public Class SincronizzazioneTest
     <InlineData(Nothing, False, "<mod><rec>0</rec><rec>0</rec></mod>")>
     Public Sub ControlloModifiche_ReadsAndResetsThisDevicesFlag(ByVal servito As String, ByVal atteso As Boolean, ByVal caricato As String)
         Dim g = Gestore(1)
-        Dim porta As Integer
-        Using archivio As New ArchivioFinto(g)
+        Using archivio As New ArchivioFinto(g), http As New SitoFinto
             Directory.CreateDirectory(Path.Combine(archivio.Cartella, "licenze", "mod"))
-            Dim http = ServiHttp(servito, porta)
-            g.Domini.ArchivioOP = "127.0.0.1:" & porta
+            ' The archive's HTTP side: the mod file, or a 404 when there is none.
+            If servito IsNot Nothing Then http.Pagine("licenze/mod/1234.xml") = servito
+            g.Domini.ArchivioOP = New Uri(http.Indirizzo).Authority
             Try
                 Dim sync As New BradeNor.Comunicazione.Sincronizzazione
                 Assert.Equal(atteso, sync.ControlloModifiche())
@@ -53,7 +33,6 @@ Public Class SincronizzazioneTest
                     Assert.Equal(caricato, XDocument.Load(sul_server).ToString(SaveOptions.DisableFormatting))
                 End If
             Finally
-                http.Close()
                 File.Delete("1234.xml")
             End Try
         End Using
