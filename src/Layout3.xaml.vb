@@ -46,7 +46,6 @@ Partial Public Class Layout3
             slide.Altezza = m_altezza
             slide.Larghezza = m_larghezza
             slide.AdattaGrandezza()
-            slide.AdattaGrandezza()
             slide.ClearSlide()
             Me.fraSlide.Height = m_altezza
             Me.fraSlide.Width = m_larghezza
@@ -272,6 +271,7 @@ Partial Public Class Layout3
             slide = Generale.p_gestore.GestInterfacce.CreaPagina(GestoreInterfacce.e_interfaccia.e_nuvola)
             slide.Altezza = m_altezza
             slide.Larghezza = m_larghezza
+            slide.AdattaGrandezza()
             Me.fraSlide.Navigate(slide)
 
             ' The implicit conversion throws if the ticker frame holds something other than RSS2.

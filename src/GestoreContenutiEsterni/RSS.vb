@@ -113,9 +113,9 @@ Namespace GestoreContenutiEsterni
                         Else
                             ritorno = vbCrLf
                         End If
-                        ' Result shape: "Title - Descr <RS>(Fonte^n)", where RS is Chr(30), which
-                        ' AnimazioneRSS.Cambia1 splits on, and n is the source's index.
-                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}^{6})", dataura, title, ritorno, descr, nomefonte, Chr(30), CInt(_fonte))
+                        ' Result shape: "Title - Descr <RS>(Fonte)<RS>^", where RS is Chr(30),
+                        ' which frames the source name, and "^" closes each news item.
+                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}){5}^{6}", dataura, title, ritorno, descr, nomefonte, Chr(30), "")
                         notizia = notizia.Replace(vbLf, " ").Replace(vbTab, " ")
                         ' Triple spaces go first, then doubles, so a run of three becomes one
                         ' space.

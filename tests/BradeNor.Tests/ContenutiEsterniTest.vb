@@ -31,8 +31,8 @@ Public Class ContenutiEsterniTest
             g.LinkEsterni = New BradeNor.GestioneDati.Fissi.LinkEsterni
             g.LinkEsterni(2) = sito.Indirizzo & "feed.xml"
             Dim rss As New BradeNor.GestoreContenutiEsterni.RSS
-            Dim attese As String() = {"Titolo uno - Testo uno " & Chr(30) & "(Corriere della Sera^2)",
-                                      "Titolo due - Testo . due " & Chr(30) & "(Corriere della Sera^2)"}
+            Dim attese As String() = {"Titolo uno - Testo uno " & Chr(30) & "(Corriere della Sera)" & Chr(30) & "^",
+                                      "Titolo due - Testo . due " & Chr(30) & "(Corriere della Sera)" & Chr(30) & "^"}
 
             rss.LeggiRSS(BradeNor.GestoreContenutiEsterni.RSS.e_fonti.e_corriere_della_sera)
             Assert.Equal(attese, DirectCast(Campo(rss, "m_notizie"), ArrayList).ToArray(GetType(String)))
