@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' The archive as the tests see it: a temp folder served over FTP on 127.0.0.1 by the stand-in
@@ -16,18 +15,7 @@ Public Class ArchivioFinto
         Directory.CreateDirectory(Cartella)
         Dim script As String = Path.Combine(CartellaProgetto(), "stubs", "archivio", "archivio.py")
         m_processo = Process.Start(New ProcessStartInfo("/usr/bin/python3", String.Format("""{0}"" ""{1}"" {2} utente segreta", script, Cartella, Porta)) With {.UseShellExecute = False})
-        Dim pronto As Boolean = False
-        For tentativo As Integer = 1 To 100
-            Try
-                Using New TcpClient("127.0.0.1", Porta)
-                End Using
-                pronto = True
-                Exit For
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
-        If Not pronto Then Throw New InvalidOperationException("the FTP stand-in did not start")
+        Connetti(Porta, 100).Close()
         gestore.Arch_Credenziali = New BradeNor.GestioneDati.ArchivioCredenziali
         gestore.Arch_Credenziali.AggiungiCredenziali("127.0.0.1", "127.0.0.1:" & Porta, "utente", "segreta")
     End Sub

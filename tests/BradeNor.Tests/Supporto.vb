@@ -33,20 +33,25 @@ Public Module Supporto
     End Function
 
     ''' <summary>
-    ''' Sends one "$"-terminated message and reads the reply up to its "$". The servers start
-    ''' listening on their own thread, so the connection is tried again for a short while.
+    ''' Connects to a server on 127.0.0.1 that starts listening on its own thread or process,
+    ''' trying again every 100 ms; the last failure is thrown.
     ''' </summary>
-    Public Function InviaERicevi(ByVal porta As Integer, ByVal messaggio As String) As String
-        Dim client As TcpClient = Nothing
-        For tentativo As Integer = 1 To 20
+    Public Function Connetti(ByVal porta As Integer, ByVal tentativi As Integer) As TcpClient
+        For tentativo As Integer = 1 To tentativi
             Try
-                client = New TcpClient("127.0.0.1", porta)
-                Exit For
-            Catch ex As SocketException When tentativo < 20
+                Return New TcpClient("127.0.0.1", porta)
+            Catch ex As SocketException When tentativo < tentativi
                 Threading.Thread.Sleep(100)
             End Try
         Next
-        Using client
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Sends one "$"-terminated message and reads the reply up to its "$".
+    ''' </summary>
+    Public Function InviaERicevi(ByVal porta As Integer, ByVal messaggio As String) As String
+        Using client As TcpClient = Connetti(porta, 20)
             client.ReceiveTimeout = 5000
             Dim flusso As NetworkStream = client.GetStream()
             Dim dati As Byte() = Text.Encoding.ASCII.GetBytes(messaggio)
