@@ -40,7 +40,9 @@ Public Class Eliminacode2
         Dim full_nome As String = m_nomeclasse & "." & nome
         Try
             ' A DispatcherTimer raises Tick on the dispatcher thread that created it, so
-            ' LeggiFile and the event handlers run on that thread.
+            ' LeggiFile and the event handlers run on that thread. A timer from an earlier Avvia
+            ' is stopped first.
+            If m_timer IsNot Nothing Then m_timer.Stop()
             m_timer = New DispatcherTimer
             m_timer.Interval = New TimeSpan(0, 0, 1)
             AddHandler m_timer.Tick, AddressOf LeggiFile

@@ -130,6 +130,7 @@ Public Class Eliminacode3
             ' If Avvia never created the client, this throws and the error is logged.
             RemoveHandler m_client_ricevi.ev_ricevi, AddressOf Ricevi
             RemoveHandler m_client_ricevi.ev_errore, AddressOf ErroreSocket
+            m_client_ricevi.CloseConnection()
             m_client_ricevi = Nothing
 
         Catch ex As Exception

@@ -159,7 +159,8 @@ Public Class SocketClient
                         str_buff = "exit2"
                     Else
                         str_buff = Ricevi()
-                        RaiseEvent ev_ricevi(str_buff, m_numero_pulsante)
+                        ' Nothing (a receive timeout) is no message: the loop keeps waiting.
+                        If str_buff IsNot Nothing Then RaiseEvent ev_ricevi(str_buff, m_numero_pulsante)
                     End If
                 Else
                     str_buff = "exit"
@@ -170,8 +171,10 @@ Public Class SocketClient
                 CloseConnection()
             End If
         Catch ex As SocketException
+            CloseConnection()
             RaiseEvent ev_non_connesso(m_numero_pulsante)
         Catch ex As Exception
+            CloseConnection()
             RaiseEvent ev_errore(ex.ToString)
         End Try
     End Sub
@@ -194,7 +197,7 @@ Public Class SocketClient
             ' When not connected this returns False without raising ev_errore.
             If m_socket IsNot Nothing AndAlso m_socket.Connected AndAlso CheckConnessione() Then
                 m_socket.SendTimeout = m_time_out
-                m_socket.Send(tmp_buff, 0, tmp_buff.Length, SocketFlags.DontRoute)
+                m_socket.Send(tmp_buff, 0, tmp_buff.Length, SocketFlags.None)
                 Invia = True
             End If
             Return Invia
@@ -213,29 +216,32 @@ Public Class SocketClient
     Public Function Ricevi() As String
         Try
             Ricevi = Nothing
-            Dim buff(255) As Byte
+            Dim buff(0) As Byte
             If m_socket IsNot Nothing And m_socket.Connected Then
                 m_socket.ReceiveTimeout = m_time_out
-                ' Only one read of at most 255 bytes is made. Any text after the first '$' in that
-                ' read is dropped, and a read with no '$' returns Nothing.
-                If m_socket.Receive(buff, 0, 255, SocketFlags.None) > 0 Then
-                    Dim tmp_string As String = System.Text.Encoding.ASCII.GetString(buff)
+                ' One byte at a time up to the first '$': a message split across reads arrives
+                ' whole, and the text after the '$' stays on the socket for the next call.
+                Dim tmp_string As String = ""
+                Do While m_socket.Receive(buff, 0, 1, SocketFlags.None) > 0
+                    tmp_string &= System.Text.Encoding.ASCII.GetString(buff)
                     Dim pos As Integer = tmp_string.IndexOf("$")
                     If pos > -1 Then
                         Ricevi = tmp_string.Substring(0, pos)
+                        Return Ricevi
                     End If
-                Else
-                    ' Zero bytes means the server closed the stream; "exit" makes the loop in
-                    ' AvviaClient close the socket.
-                    Ricevi = "exit"
-                End If
+                Loop
+                ' Zero bytes means the server closed the stream; "exit" makes the loop in
+                ' AvviaClient close the socket.
+                Ricevi = "exit"
             Else
                 Ricevi = "exit"
             End If
             Return Ricevi
+        Catch ex As SocketException When ex.SocketErrorCode = SocketError.TimedOut
+            ' A receive timeout yields Nothing rather than "exit", so the receive loop keeps
+            ' waiting; it is no error.
+            Return Nothing
         Catch ex As Exception
-            ' A receive timeout also ends here and yields Nothing rather than "exit", so the
-            ' receive loop keeps waiting.
             RaiseEvent ev_errore(ex.ToString)
             Return Nothing
         End Try

@@ -8,6 +8,7 @@ Public Class SocketServer
     Private m_socket_listener As System.Net.Sockets.Socket
     Private m_socket_ricevuto As System.Net.Sockets.Socket()
     Private m_thread As System.Threading.Thread()
+    Private ReadOnly m_blocco As New Object
     'Properties
     Public Property Porta() As String
         Get
@@ -71,6 +72,7 @@ Public Class SocketServer
                     Next
                     Exit While
                 Catch i As Exception
+                    If m_socket_listener IsNot Nothing Then m_socket_listener.Close()
                     Threading.Thread.Sleep(500)
                 End Try
             End While
@@ -92,8 +94,10 @@ Public Class SocketServer
                 RaiseEvent ev_operazione("Client connesso dall'indirizzo " + i_addr_client_tmp + ".")
                 cmd_ric = ReceiveStart(num_thread)
                 RaiseEvent ev_operazione("Testo " + cmd_ric + " ricevuto dal client dall'indirizzo " + i_addr_client_tmp + ".")
-                RaiseEvent ev_ricevuto(cmd_ric)
-                SendStart(m_val_ritorno, num_thread)
+                SyncLock m_blocco
+                    RaiseEvent ev_ricevuto(cmd_ric)
+                    SendStart(m_val_ritorno, num_thread)
+                End SyncLock
                 RaiseEvent ev_operazione("Valore di ritorno inviato al client all'inidirizzo " + i_addr_client_tmp + ".")
                 DisconnectConnection(num_thread)
                 RaiseEvent ev_operazione("Socket disconnesso.")
@@ -130,6 +134,7 @@ Public Class SocketServer
                     Next
                     Exit While
                 Catch i As Exception
+                    If m_socket_listener IsNot Nothing Then m_socket_listener.Close()
                     Threading.Thread.Sleep(500)
                 End Try
             End While
@@ -146,6 +151,8 @@ Public Class SocketServer
             Do
                 Dim addr_client As String = (CType(m_socket_ricevuto(indice_socket).RemoteEndPoint, System.Net.IPEndPoint)).Address.ToString
                 cmd_ric = ReceiveStart(indice_socket)
+                ' A client that closed its connection ends this thread only.
+                If Not m_socket_ricevuto(indice_socket).Connected Then Return
                 RaiseEvent ev_ricevuto(cmd_ric)
             Loop Until cmd_ric = "exit"
             DisposeConnection()
@@ -166,8 +173,10 @@ Public Class SocketServer
                 RaiseEvent ev_operazione("Client connesso dall'indirizzo " + i_addr_client_tmp + ".")
                 cmd_ric = ReceiveStart(num_thread)
                 RaiseEvent ev_operazione("Testo " + cmd_ric + " ricevuto dal client dall'indirizzo " + i_addr_client_tmp + ".")
-                RaiseEvent ev_ricevuto(cmd_ric)
-                SendStart(m_val_ritorno, num_thread)
+                SyncLock m_blocco
+                    RaiseEvent ev_ricevuto(cmd_ric)
+                    SendStart(m_val_ritorno, num_thread)
+                End SyncLock
                 RaiseEvent ev_operazione("Valore di ritorno inviato al client all'inidirizzo " + i_addr_client_tmp + ".")
                 DisconnectConnection(num_thread)
                 RaiseEvent ev_operazione("Socket disconnesso.")
@@ -185,7 +194,7 @@ Public Class SocketServer
             If Not m_socket_ricevuto Is Nothing Then
                 If m_socket_ricevuto(ind).Connected Then
                     m_socket_ricevuto(ind).SendTimeout = 2000
-                    m_socket_ricevuto(ind).Send(data, 0, data.Length, Net.Sockets.SocketFlags.DontRoute)
+                    m_socket_ricevuto(ind).Send(data, 0, data.Length, Net.Sockets.SocketFlags.None)
                 End If
             End If
         Catch ex As Exception
@@ -197,15 +206,21 @@ Public Class SocketServer
         Dim message As String, data2() As Byte, stringa_ric As String, index As Integer
         Try
             message = Nothing
-            data2 = New Byte(255) {}
+            data2 = New Byte(0) {}
+            stringa_ric = ""
             m_socket_ricevuto(ind).ReceiveTimeout = 2000
-            If m_socket_ricevuto(ind).Receive(data2, 0, 255, System.Net.Sockets.SocketFlags.None) > 0 Then
-                stringa_ric = System.Text.Encoding.ASCII.GetString(data2)
+            ' One byte at a time up to the "$": a message split across reads, or longer than one
+            ' read, arrives whole, and a following message stays on the socket for the next call.
+            Do While m_socket_ricevuto(ind).Receive(data2, 0, 1, System.Net.Sockets.SocketFlags.None) > 0
+                stringa_ric &= System.Text.Encoding.ASCII.GetString(data2)
                 index = stringa_ric.IndexOf("$")
                 If index > -1 Then
                     message = stringa_ric.Substring(0, index)
+                    Return message
                 End If
-            End If
+            Loop
+            ' The client closed the connection before a "$".
+            DisconnectConnection(ind)
             Return message
         Catch ex As Exception
             m_errore = ex.ToString
@@ -224,6 +239,9 @@ Public Class SocketServer
         Catch ex As Exception
             m_errore = ex.ToString
             RaiseEvent ev_errore(m_errore)
+        Finally
+            ' The next Accept puts a new socket in this slot, so this one is released here.
+            If Not m_socket_ricevuto(ind) Is Nothing Then m_socket_ricevuto(ind).Close()
         End Try
     End Sub
     Public Sub Dispose()

@@ -15,6 +15,7 @@ Public Class SocketServer2
     Private m_val_ritorno As String
     Private m_time_out As Integer
     Private m_socket_listener As Socket
+    Private ReadOnly m_blocco As New Object
 
 #Region "Proprietà"
     Public Property Porta As String
@@ -134,20 +135,22 @@ Public Class SocketServer2
     'Thread per la gestione di un client
     Private Sub StartAccept(ByVal _sender As Object)
         ' ev_ricevuto runs synchronously before Invia, so a handler that calls ValoreRitorno sets
-        ' the reply sent for this same message. If nothing valid was received, the handler gets
-        ' Nothing.
+        ' the reply sent for this same message; the lock keeps another client's handler from
+        ' setting it in between. If nothing valid was received, the handler gets Nothing.
         Try
             'Ricevo la risposta dal client
             RaiseEvent ev_operazione("In attesa di messaggio da parte del clint")
             Dim _messaggio As String = Ricevi(_sender)
             RaiseEvent ev_operazione("Messaggio del client ricevuto")
-            'genero l'evento delle notifiche ricevute
-            RaiseEvent ev_ricevuto(_messaggio)
-            'invio un messaggio di ritorno
-            RaiseEvent ev_operazione("Invio del messaggio di ritorno al client")
-            ' If no reply was ever set, Nothing + "$" yields "$", so the client still receives a
-            ' bare terminator.
-            Invia(m_val_ritorno, _sender)
+            SyncLock m_blocco
+                'genero l'evento delle notifiche ricevute
+                RaiseEvent ev_ricevuto(_messaggio)
+                'invio un messaggio di ritorno
+                RaiseEvent ev_operazione("Invio del messaggio di ritorno al client")
+                ' If no reply was ever set, Nothing + "$" yields "$", so the client still receives a
+                ' bare terminator.
+                Invia(m_val_ritorno, _sender)
+            End SyncLock
             RaiseEvent ev_operazione("Messaggio di ritorno inviato al client")
             'Chiudo la connessione con il client
             Disconnetti(_sender)
@@ -175,7 +178,7 @@ Public Class SocketServer2
             'Invio del messaggio
             If _socket IsNot Nothing AndAlso _socket.Connected Then
                 _socket.SendTimeout = 2000
-                _socket.Send(msg, 0, msg.Length, SocketFlags.DontRoute)
+                _socket.Send(msg, 0, msg.Length, SocketFlags.None)
             End If
         Catch ex As Exception
             RaiseEvent ev_errore(ex.ToString)
@@ -183,9 +186,9 @@ Public Class SocketServer2
     End Sub
 
     ''' <summary>
-    ''' A single Receive of at most 255 bytes with a 2000 ms timeout. For example, the bytes
-    ''' "PING$xyz" return "PING". The result is Nothing when no data arrives, when no "$" appears
-    ''' within that one read, or on timeout or error.
+    ''' Reads, with a 2000 ms timeout for each read, until a "$" arrives. For example, the bytes
+    ''' "PING$xyz" return "PING". The result is Nothing when the client closes before a "$", or
+    ''' on timeout or error.
     ''' </summary>
     Public Function Ricevi(ByVal _socket As Socket) As String
         Try
@@ -193,14 +196,18 @@ Public Class SocketServer2
             'Ricezione picca piu messaggio con timeOut
             Dim _byte(255) As Byte
             _socket.ReceiveTimeout = 2000
-            If (_socket.Receive(_byte, 0, 255, SocketFlags.None) > 0) Then
+            Dim _messaggio As String = ""
+            Dim _eom As Integer = -1
+            Dim _letti As Integer
+            Do
+                _letti = _socket.Receive(_byte, 0, 255, SocketFlags.None)
                 'Traduco il messaggio nella stringa del file
-                Dim _messaggio As String = Encoding.ASCII.GetString(_byte)
+                _messaggio &= Encoding.ASCII.GetString(_byte, 0, _letti)
                 'cerco il carattere tappo del messaggio
-                Dim _eom As Integer = _messaggio.IndexOf("$")
-                If (_eom > -1) Then
-                    _ret = _messaggio.Substring(0, _eom)
-                End If
+                _eom = _messaggio.IndexOf("$")
+            Loop Until _eom > -1 OrElse _letti = 0
+            If (_eom > -1) Then
+                _ret = _messaggio.Substring(0, _eom)
             End If
             Return _ret
         Catch ex As Exception
@@ -226,6 +233,9 @@ Public Class SocketServer2
             End If
         Catch ex As Exception
             RaiseEvent ev_errore(ex.ToString)
+        Finally
+            ' Reached with the socket still set only when Shutdown or Disconnect threw.
+            If _socket IsNot Nothing Then _socket.Close()
         End Try
     End Sub
 

@@ -33,6 +33,7 @@ Public Class Sincronizzazione
         e_vero = 0
         e_falso = 1
         e_non_letto = 2
+        e_aggiunto = 3
     End Enum
 
     Private m_pal_tmp As String
@@ -202,6 +203,7 @@ Public Class Sincronizzazione
             Dim PercorsoArchivio As String = String.Format("http://{0}/{1}", pis)
             ' e_vero: the flag is "1", so the local copy is reset to 0 and uploaded so the next
             ' check reads false. e_non_letto: the file is rebuilt with all flags at 0 and
+            ' uploaded. e_aggiunto: the server's file, with this device's rec added at 0, is
             ' uploaded. e_falso: nothing is written.
             Dim Locdoc As Sincronizzazione.e_lettura = LeggiSwModifica(PercorsoArchivio, NomeFile)
             Dim doc As XDocument = Nothing
@@ -217,7 +219,7 @@ Public Class Sincronizzazione
 
             End Select
 
-            If Locdoc = Sincronizzazione.e_lettura.e_non_letto Or Locdoc = Sincronizzazione.e_lettura.e_vero Then
+            If Locdoc = Sincronizzazione.e_lettura.e_non_letto Or Locdoc = Sincronizzazione.e_lettura.e_vero Or Locdoc = Sincronizzazione.e_lettura.e_aggiunto Then
 
                 ' If RicreaFileMod failed, doc is Nothing and nothing is saved. Any local file
                 ' left from an earlier run is still uploaded.
@@ -249,9 +251,19 @@ Public Class Sincronizzazione
 
             Try
 
-                ' Any load failure, or a NumMAC beyond the number of rec elements, ends here as
-                ' e_non_letto, and the caller then rebuilds the file.
+                ' A file that is missing or unreadable ends here as e_non_letto, and the caller
+                ' then rebuilds it. A server that cannot be reached gives e_falso.
                 Dim DocVer As XDocument = XDocument.Load(perc)
+                ' A NumMAC beyond the rec elements: the missing ones are added at 0, and the other
+                ' devices' flags are kept.
+                Dim numero_rec As Integer = DocVer.Descendants("mod").Elements("rec").Count
+                If numero_rec <= CInt(Generale.p_gestore.DatiLicenza.NumMAC) Then
+                    For i As Integer = numero_rec To CInt(Generale.p_gestore.DatiLicenza.NumMAC)
+                        DocVer.Descendants("mod").ElementAt(0).Add(New XElement("rec", 0))
+                    Next
+                    DocVer.Save(nome)
+                    Return e_lettura.e_aggiunto
+                End If
                 Dim valore As String = DocVer.Descendants("mod").Elements("rec").ElementAt(CInt(Generale.p_gestore.DatiLicenza.NumMAC)).Value
 
                 ' Only the exact text "1" counts as pending. Any other value returns e_falso.
@@ -263,6 +275,8 @@ Public Class Sincronizzazione
                 Return e_lettura.e_falso
 
 
+            Catch ex As Net.WebException When Not (TypeOf ex.Response Is Net.HttpWebResponse AndAlso CType(ex.Response, Net.HttpWebResponse).StatusCode = Net.HttpStatusCode.NotFound)
+                Return e_lettura.e_falso
             Catch ex As Exception
                 Return e_lettura.e_non_letto
             End Try

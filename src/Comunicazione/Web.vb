@@ -83,9 +83,10 @@ Public Class Web
                 End If
                 Do While (bytesRead <> 0)
                     F_Download.Write(buffer, 0, bytesRead)
-                    bytesRead = stream_interno.Read(buffer, 0, 1024)
                     byte_trasferiti += bytesRead
-                    If _avanzamento Then
+                    bytesRead = stream_interno.Read(buffer, 0, 1024)
+                    ' With no size (0) there is no percentage to give: only the end, at 100.
+                    If _avanzamento And max > 0 Then
                         ' Example: 51200 bytes of a 102400-byte file gives 50.
                         Dim VARPERCINT = byte_trasferiti * 100 / max
                         VARPERCINT = Int(VARPERCINT)
@@ -128,8 +129,8 @@ Public Class Web
     Public Sub DownloadFileOld(_addr As String, _percfile As String, _e_cred As e_server, _avanzamento As Boolean)
 
         Dim FtpServer As FtpWebRequest
-        Dim F_Download As FileStream
-        Dim Risposta As FtpWebResponse
+        Dim F_Download As FileStream = Nothing
+        Dim Risposta As FtpWebResponse = Nothing
         Dim tag As String = Reflection.MethodBase.GetCurrentMethod.Name
         Dim descrizione_errore As String = Me.m_nomeclasse & "." & tag
         Dim numerosi As Integer = 0
@@ -173,8 +174,8 @@ Public Class Web
                     str_conta = 9
                     Do While (bytesRead <> 0)
                         F_Download.Write(buffer, 0, bytesRead)
-                        bytesRead = VARSTREAM.Read(buffer, 0, 1024)
                         byte_trasf += bytesRead
+                        bytesRead = VARSTREAM.Read(buffer, 0, 1024)
                         If _avanzamento Then
                             RaiseEvent ev_avanza(max, byte_trasf)
                         End If
@@ -198,6 +199,10 @@ Public Class Web
                         numerosi += 1
                         bened = False
                     End If
+                Finally
+                    ' A failed attempt releases the local file and the reply before the next one.
+                    If F_Download IsNot Nothing Then F_Download.Close()
+                    If Risposta IsNot Nothing Then Risposta.Close()
                 End Try
             Loop Until bened
         Catch ex As Exception
@@ -285,6 +290,8 @@ Public Class Web
             Dim bened As Boolean = False
             Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
             Do
+                Dim Str As FileStream = Nothing
+                Dim ReqStream As Stream = Nothing
                 Try
                     Dim newInfo As FileInfo = New FileInfo(_percfile)
                     Dim FTPServer As FtpWebRequest = WebRequest.Create("ftp://" + cred.Percorso + vind + _addr)
@@ -294,8 +301,8 @@ Public Class Web
 
                     Dim buffer As Byte() = New Byte(CInt(newInfo.Length)) {}
 
-                    Dim Str As FileStream = newInfo.OpenRead()
-                    Dim ReqStream As Stream = FTPServer.GetRequestStream()
+                    Str = newInfo.OpenRead()
+                    ReqStream = FTPServer.GetRequestStream()
                     Dim buffer2 As Byte() = New Byte(1023) {}
                     Dim quanti As Integer = 0
                     Dim bytes_letti As Integer = Str.Read(buffer2, 0, buffer2.Length)
@@ -322,6 +329,10 @@ Public Class Web
                         numerosi += 1
                         bened = False
                     End If
+                Finally
+                    ' Both streams are closed on every path, before a retry or return.
+                    If Str IsNot Nothing Then Str.Close()
+                    If ReqStream IsNot Nothing Then ReqStream.Close()
                 End Try
             Loop Until bened
         Catch ex As Exception
@@ -394,16 +405,18 @@ Public Class Web
             ' In milliseconds: 50 seconds before GetResponse gives up.
             Dim timeout_http As Integer = 50000
             WReq.Timeout = timeout_http
-            Dim WResp As WebResponse = WReq.GetResponse
-            str = WResp.GetResponseStream()
-            Dim sr As System.IO.StreamReader = New System.IO.StreamReader(str, System.Text.Encoding.UTF8)
-            strdaleg = sr.ReadToEnd()
-            WResp.Close()
-            str.Close()
-            str.Dispose()
-            sr.Close()
-            sr.Dispose()
-            Return strdaleg
+            ' Using closes the response, and its stream with it, on a failed read too.
+            Using WResp As WebResponse = WReq.GetResponse
+                str = WResp.GetResponseStream()
+                Dim sr As System.IO.StreamReader = New System.IO.StreamReader(str, System.Text.Encoding.UTF8)
+                strdaleg = sr.ReadToEnd()
+                WResp.Close()
+                str.Close()
+                str.Dispose()
+                sr.Close()
+                sr.Dispose()
+                Return strdaleg
+            End Using
         Catch ex As Exception
             If _gestisci_errore Then
                 Return "$Errore"

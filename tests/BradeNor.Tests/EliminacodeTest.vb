@@ -22,15 +22,17 @@ Public Class EliminacodeTest
         gestore.Eliminacode = eliminacode
         Dim ricevuti As New List(Of String)
         Dim arrivato As New ManualResetEvent(False)
-        ' As Layout2/Layout5.AvanzaNumeroRete: step, then answer the number through ValoreRitorno.
+        ' As Layout2/Layout5.AvanzaNumeroRete: step, answer the number through ValoreRitorno, then
+        ' play the sound and update the screen (the pause).
         AddHandler eliminacode.ev_avanza, Sub(indietro As Boolean, cassa As Integer)
                                               ricevuti.Add(indietro & "/" & cassa)
-                                              gestore.Eliminacode.ValoreRitorno("07")
+                                              gestore.Eliminacode.ValoreRitorno("0" & cassa)
+                                              Thread.Sleep(100)
                                               arrivato.Set()
                                           End Sub
         eliminacode.Avvia()
         Try
-            Assert.Equal("07$", InviaERicevi(porta, "A_3_1$"))
+            Assert.Equal("03$", InviaERicevi(porta, "A_3_1$"))
             Assert.True(arrivato.WaitOne(5000))
             Assert.Equal({"False/3"}, ricevuti.ToArray())
 
@@ -45,6 +47,14 @@ Public Class EliminacodeTest
             InviaERicevi(porta, "5_-1$")
             Assert.True(arrivato.WaitOne(5000))
             Assert.Equal({"False/3", "True/5"}, ricevuti.ToArray())
+
+            ' Two desks at once: each gets the answer set for its own message.
+            Dim sei As String = Nothing
+            Dim secondo As New Thread(Sub() sei = InviaERicevi(porta, "A_6_1$"))
+            secondo.Start()
+            Assert.Equal("04$", InviaERicevi(porta, "A_4_1$"))
+            secondo.Join()
+            Assert.Equal("06$", sei)
         Finally
             eliminacode.Dispose()
         End Try
@@ -87,13 +97,13 @@ Public Class EliminacodeTest
         gestore.Imp.PortaEliminacode = CStr(DirectCast(server.LocalEndpoint, Net.IPEndPoint).Port)
 
         Dim eliminacode3 As New BradeNor.Eliminacode3
-        Dim numeri As BradeNor.GestioneDati.NumeriEliminacodeComplesso = Nothing
-        Dim silenzioso As Boolean = False
-        Dim arrivato As New ManualResetEvent(False)
+        Dim numeri As New List(Of BradeNor.GestioneDati.NumeriEliminacodeComplesso)
+        Dim silenzioso As New List(Of Boolean)
+        Dim arrivato As New Semaphore(0, 3)
         AddHandler eliminacode3.ev_avanza, Sub(n As BradeNor.GestioneDati.NumeriEliminacodeComplesso, nosuono As Boolean)
-                                               numeri = n
-                                               silenzioso = nosuono
-                                               arrivato.Set()
+                                               numeri.Add(n)
+                                               silenzioso.Add(nosuono)
+                                               arrivato.Release()
                                            End Sub
         Try
             eliminacode3.Avvia()
@@ -103,22 +113,32 @@ Public Class EliminacodeTest
                 Dim letti As Integer = client.GetStream().Read(buffer, 0, buffer.Length)
                 Assert.Equal("2_-1$", Text.Encoding.ASCII.GetString(buffer, 0, letti))
 
-                Dim messaggio As Byte() = Text.Encoding.ASCII.GetBytes("12-0-1_7-2-3_5-1-0_3-8-2_start$")
-                client.GetStream().Write(messaggio, 0, messaggio.Length)
-                Assert.True(arrivato.WaitOne(5000))
+                ' Two messages in one write, then one in two writes.
+                For Each parte As String In {"12-0-1_7-2-3_5-1-0_3-8-2_start$1-1-1_2-2-2_3-3-3_4-4-4$4-4", "-4_1-1-1_2-2-2_3-3-3$"}
+                    Dim messaggio As Byte() = Text.Encoding.ASCII.GetBytes(parte)
+                    client.GetStream().Write(messaggio, 0, messaggio.Length)
+                    Thread.Sleep(100)
+                Next
+                For i As Integer = 1 To 3
+                    Assert.True(arrivato.WaitOne(5000))
+                Next
             End Using
         Finally
             server.Stop()
             eliminacode3.Dispose()
         End Try
 
-        Assert.True(silenzioso)
+        Assert.Equal({True, False, False}, silenzioso.ToArray())
         Dim letti_numeri As New List(Of String)
-        For i As Integer = 0 To 4
-            numeri.Item(i)
-            letti_numeri.Add(numeri.Numero & "-" & numeri.Servizio & "-" & numeri.Cassa)
+        For Each gruppo In numeri
+            For i As Integer = 0 To 4
+                gruppo.Item(i)
+                letti_numeri.Add(gruppo.Numero & "-" & gruppo.Servizio & "-" & gruppo.Cassa)
+            Next
         Next
-        Assert.Equal({"12-0-1", "7-2-3", "5-1-0", "3-8-2", "--"}, letti_numeri.ToArray())
+        Assert.Equal({"12-0-1", "7-2-3", "5-1-0", "3-8-2", "--",
+                      "1-1-1", "2-2-2", "3-3-3", "4-4-4", "--",
+                      "4-4-4", "1-1-1", "2-2-2", "3-3-3", "--"}, letti_numeri.ToArray())
     End Sub
 
 End Class

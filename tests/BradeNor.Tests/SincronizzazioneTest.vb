@@ -15,13 +15,15 @@ Public Class SincronizzazioneTest
     <InlineData("<mod><rec>0</rec><rec>1</rec></mod>", True, "<mod><rec>0</rec><rec>0</rec></mod>")>
     <InlineData("<mod><rec>1</rec><rec>0</rec></mod>", False, Nothing)>
     <InlineData(Nothing, False, "<mod><rec>0</rec><rec>0</rec></mod>")>
+    <InlineData("<mod><rec>1</rec></mod>", False, "<mod><rec>1</rec><rec>0</rec></mod>")>
+    <InlineData("giù", False, Nothing)>
     Public Sub ControlloModifiche_ReadsAndResetsThisDevicesFlag(ByVal servito As String, ByVal atteso As Boolean, ByVal caricato As String)
         Dim g = Gestore(1)
         Using archivio As New ArchivioFinto(g), http As New SitoFinto
             Directory.CreateDirectory(Path.Combine(archivio.Cartella, "licenze", "mod"))
-            ' The archive's HTTP side: the mod file, or a 404 when there is none.
+            ' The archive's HTTP side: the mod file, a 404 when there is none, or ("giù") down.
             If servito IsNot Nothing Then http.Pagine("licenze/mod/1234.xml") = servito
-            g.Domini.ArchivioOP = New Uri(http.Indirizzo).Authority
+            g.Domini.ArchivioOP = If(servito = "giù", "127.0.0.1:" & PortaLibera(), New Uri(http.Indirizzo).Authority)
             Try
                 Dim sync As New BradeNor.Comunicazione.Sincronizzazione
                 Assert.Equal(atteso, sync.ControlloModifiche())

@@ -48,14 +48,18 @@ Public Module Supporto
     End Function
 
     ''' <summary>
-    ''' Sends one "$"-terminated message and reads the reply up to its "$".
+    ''' Sends one "$"-terminated message, in the parts given with a pause between them, and reads
+    ''' the reply up to its "$".
     ''' </summary>
-    Public Function InviaERicevi(ByVal porta As Integer, ByVal messaggio As String) As String
+    Public Function InviaERicevi(ByVal porta As Integer, ByVal ParamArray parti As String()) As String
         Using client As TcpClient = Connetti(porta, 20)
             client.ReceiveTimeout = 5000
             Dim flusso As NetworkStream = client.GetStream()
-            Dim dati As Byte() = Text.Encoding.ASCII.GetBytes(messaggio)
-            flusso.Write(dati, 0, dati.Length)
+            For Each parte As String In parti
+                If parte IsNot parti(0) Then Threading.Thread.Sleep(100)
+                Dim dati As Byte() = Text.Encoding.ASCII.GetBytes(parte)
+                flusso.Write(dati, 0, dati.Length)
+            Next
             Dim risposta As New Text.StringBuilder
             Dim buffer(255) As Byte
             Do

@@ -19,6 +19,19 @@ Public Class WebTest
             web.UploadFile(locale, "comp/caricato.bat", BradeNor.Comunicazione.Web.e_server.e_archivioop)
             Threading.Thread.Sleep(300)
             Assert.Equal("echo pulito", archivio.Leggi("comp/caricato.bat"))
+
+            ' With progress on, a size that could not be read (0) still downloads at the first try:
+            ' the file comes after both size attempts have failed.
+            Dim prima_size As Integer = ContaNelLog("[BradeNor.Comunicazione.Web.GrandezzaFile]")
+            Dim prima As Integer = ContaNelLog("[BradeNor.Comunicazione.Web.DownloadFile]")
+            Dim scarica = Threading.Tasks.Task.Run(Sub() web.DownloadFile("comp/tardi.bat", locale, BradeNor.Comunicazione.Web.e_server.e_archivioop, True, Nothing))
+            Do Until ContaNelLog("[BradeNor.Comunicazione.Web.GrandezzaFile]") = prima_size + 2 OrElse scarica.IsCompleted
+                Threading.Thread.Sleep(50)
+            Loop
+            archivio.Scrivi("comp/tardi.bat", "echo tardi")
+            Assert.True(scarica.Wait(10000))
+            Assert.Equal("echo tardi", File.ReadAllText(locale))
+            Assert.Equal(prima, ContaNelLog("[BradeNor.Comunicazione.Web.DownloadFile]"))
         End Using
     End Sub
 
