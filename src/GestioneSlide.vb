@@ -232,6 +232,7 @@ Public Class GestioneSlide
         Dim nome_modulo As String = m_nomeclasse & "." & nome_metodo
 
         Try
+            If m_animazione Is Nothing Then m_animazione = New GestioneAnimazioni.AnimazioneSlide
             'Controllo se la slide può riprodurre contennuti esterni
             If m_animazione.ControlloEsterni() Then
                 'Avvio i relativi contenuti animati
@@ -701,8 +702,7 @@ Public Class GestioneSlide
         Try
 
             ' Tipo 1, 2 and 3 pick the off, ser and cmn sections of the schedule file. Any other
-            ' Tipo throws here, and because the Try wraps the whole loop, every later slide is
-            ' dropped. m_sequenza keeps only the slides added before the failing one.
+            ' Tipo throws for that record, which is then left out of m_sequenza.
             Dim sitipi() As String = New String() {"off", "ser", "cmn"}
 
             'Dichiaro e carico un Arraylist che mi andrà a contenere le singole slide complete di transizione
@@ -711,66 +711,72 @@ Public Class GestioneSlide
             'Compongo le slide
             For ind_slide As Integer = 0 To max_img - 1
 
-                'Leggo e archivio le variabili che mi servono
-                'guardando gli schermi e i palinsesti
-                Dim TipoSlide As Integer = CInt(m_xSch.Descendants("schermo1").Elements("palinsesti").Elements("pal").Elements("rec").ElementAt(ind_slide).@Tipo)
-                Dim NumSlide As Integer = CInt(m_xSch.Descendants("schermo1").Elements("palinsesti").Elements("pal").Elements("rec").ElementAt(ind_slide).@Num)
-                ' NumSlide is a position among the rec elements of that section, not a match on
-                ' their Num attribute. Reordering the records in the schedule file changes which
-                ' slide each screen entry shows.
-                Dim valore_standby As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Standby
-                ' A missing Standby attribute means the slide is not in standby. A value present
-                ' must be convertible by CBool, such as "true" or "false".
-                Dim cambio_standby As Boolean = If(valore_standby IsNot Nothing, CBool(valore_standby), False)
-                Dim valore_scadenza As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@SWdata
-                ' SWdata switches on the date window check below. When it is absent, the slide
-                ' ignores DatIni and DatFin.
-                Dim cambio_scadenza_dataora As Boolean = If(valore_scadenza IsNot Nothing, CBool(valore_scadenza), False)
-                Dim mini_standby As Boolean = False
+                Try
+                    'Leggo e archivio le variabili che mi servono
+                    'guardando gli schermi e i palinsesti
+                    Dim TipoSlide As Integer = CInt(m_xSch.Descendants("schermo1").Elements("palinsesti").Elements("pal").Elements("rec").ElementAt(ind_slide).@Tipo)
+                    Dim NumSlide As Integer = CInt(m_xSch.Descendants("schermo1").Elements("palinsesti").Elements("pal").Elements("rec").ElementAt(ind_slide).@Num)
+                    ' NumSlide is a position among the rec elements of that section, not a match on
+                    ' their Num attribute. Reordering the records in the schedule file changes which
+                    ' slide each screen entry shows.
+                    Dim valore_standby As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Standby
+                    ' A missing Standby attribute means the slide is not in standby. A value present
+                    ' must be convertible by CBool, such as "true" or "false".
+                    Dim cambio_standby As Boolean = If(valore_standby IsNot Nothing, CBool(valore_standby), False)
+                    Dim valore_scadenza As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@SWdata
+                    ' SWdata switches on the date window check below. When it is absent, the slide
+                    ' ignores DatIni and DatFin.
+                    Dim cambio_scadenza_dataora As Boolean = If(valore_scadenza IsNot Nothing, CBool(valore_scadenza), False)
+                    Dim mini_standby As Boolean = False
 
 
-                'Cambio le date inserite nel caso la scadenza fosse differente
-                'esempio 10.19 al posto di 10:19
-                If cambio_scadenza_dataora Then
-                    Dim datainiziop As Date
-                    Dim datafinep As Date
-                    ' Dates are parsed with Italian culture after turning dots into colons, so
-                    ' "10.19" is read as 10:19.
-                    Dim culture As New Globalization.CultureInfo("it-IT", False)
-                    If m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatIni IsNot Nothing Then
-                        datainiziop = Date.Parse(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatIni.Replace(".", ":"), culture)
-                    Else
-                        ' With no start date the start bound is the load time, so it always
-                        ' passes.
-                        datainiziop = Date.Now
+                    'Cambio le date inserite nel caso la scadenza fosse differente
+                    'esempio 10.19 al posto di 10:19
+                    If cambio_scadenza_dataora Then
+                        Dim datainiziop As Date
+                        Dim datafinep As Date
+                        ' Dates are parsed with Italian culture after turning dots into colons, so
+                        ' "10.19" is read as 10:19.
+                        Dim culture As New Globalization.CultureInfo("it-IT", False)
+                        If m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatIni IsNot Nothing Then
+                            datainiziop = Date.Parse(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatIni.Replace(".", ":"), culture)
+                        Else
+                            ' With no start date the start bound is the load time, so it always
+                            ' passes.
+                            datainiziop = Date.Now
+                        End If
+                        If m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatFin IsNot Nothing Then
+                            datafinep = Date.Parse(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatFin.Replace(".", ":"), culture)
+                        Else
+                            datafinep = Date.Now
+                        End If
+                        ' The window is inclusive at both ends and is checked once, while the sequence
+                        ' is built. A slide whose window opens later is not added until Carica runs
+                        ' again.
+                        If Date.Compare(Date.Now, datainiziop) >= 0 And Date.Compare(Date.Now, datafinep) <= 0 Then
+                            mini_standby = False
+                        Else
+                            mini_standby = True
+                        End If
                     End If
-                    If m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatFin IsNot Nothing Then
-                        datafinep = Date.Parse(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@DatFin.Replace(".", ":"), culture)
-                    Else
-                        datafinep = Date.Now
+
+                    ' Only slides that are neither in standby nor outside their window enter the
+                    ' sequence.
+                    If cambio_standby = False And mini_standby = False Then
+
+                        Dim Temposlide As Integer = CInt(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Tempo)
+                        Dim Nome As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Num
+                        ' The key is Tipo_Num_Tempo, with Num read from the schedule record, e.g. Tipo
+                        ' 2, Num "5", Tempo 15 gives "2_5_15". In suspension the key is "3_sos_60".
+                        Dim chiave As String = String.Format("{0}_{1}_{2}", New String() {CStr(TipoSlide), Nome, CStr(Temposlide)})
+                        m_sequenza.Add(chiave)
+
                     End If
-                    ' The window is inclusive at both ends and is checked once, while the sequence
-                    ' is built. A slide whose window opens later is not added until Carica runs
-                    ' again.
-                    If Date.Compare(Date.Now, datainiziop) >= 0 And Date.Compare(Date.Now, datafinep) <= 0 Then
-                        mini_standby = False
-                    Else
-                        mini_standby = True
-                    End If
-                End If
-
-                ' Only slides that are neither in standby nor outside their window enter the
-                ' sequence.
-                If cambio_standby = False And mini_standby = False Then
-
-                    Dim Temposlide As Integer = CInt(m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Tempo)
-                    Dim Nome As String = m_xPal.Descendants("pal").ElementAt(0).Elements(LCase(sitipi(TipoSlide - 1))).ElementAt(0).Elements("rec").ElementAt(NumSlide).@Num
-                    ' The key is Tipo_Num_Tempo, with Num read from the schedule record, e.g. Tipo
-                    ' 2, Num "5", Tempo 15 gives "2_5_15". In suspension the key is "3_sos_60".
-                    Dim chiave As String = String.Format("{0}_{1}_{2}", New String() {CStr(TipoSlide), Nome, CStr(Temposlide)})
-                    m_sequenza.Add(chiave)
-
-                End If
+                Catch ex As Exception
+                    ' A bad record is logged and passed over, and the later slides still enter.
+                    Dim errore As New Errori
+                    errore.RegistraErrore(ex.ToString, nome_modulo)
+                End Try
 
             Next
 
@@ -1073,6 +1079,7 @@ Public Class GestioneSlide
             m_xSch = Nothing
 
             If Not m_animazione Is Nothing Then m_animazione.Dispose()
+            m_animazione = Nothing
             If Not m_info Is Nothing Then m_info.Dispose()
             If Not m_suoni Is Nothing Then m_suoni.Dispose()
 

@@ -112,6 +112,8 @@ Public Class AnimazioneOroscopo
         Dim n_metodo As String = m_nomeclasse + "." + nf
 
         Try
+            ' Every start runs the three phases from the first.
+            m_fase = 0
             m_oroscopo = New GestoreContenutiEsterni.Oroscopo
 
             ''creo dei delay per scorrere
@@ -125,6 +127,8 @@ Public Class AnimazioneOroscopo
             ' raised on the calling UI thread.
             m_oroscopo.VisualizzaOroscopo()
 
+            ' A new worker for each start, so one completion runs Animazione1 once.
+            bgworker = New System.ComponentModel.BackgroundWorker
             AddHandler bgworker.RunWorkerCompleted, AddressOf Animazione1
             bgworker.WorkerSupportsCancellation = True
             bgworker.RunWorkerAsync()

@@ -166,16 +166,16 @@ Namespace GestioneAnimazioni
             Try
                 Dim lempo As Integer = 10
 
-                ' The second headline is the following entry, wrapping to 0 after the last one.
-                Dim avanza2 As Integer = m_avanza + 1
-                If avanza2 > m_sequenza.Length - 1 Then
-                    avanza2 = 0
-                End If
-
                 ' The index is wrapped here rather than after the increment, so m_avanza can sit
                 ' one past the end between calls.
                 If m_avanza > m_sequenza.Length - 1 Then
                     m_avanza = 0
+                End If
+
+                ' The second headline is the following entry, wrapping to 0 after the last one.
+                Dim avanza2 As Integer = m_avanza + 1
+                If avanza2 > m_sequenza.Length - 1 Then
+                    avanza2 = 0
                 End If
                 ' An empty sequence throws here; the error is logged, 10 is returned and nothing
                 ' changes on screen.

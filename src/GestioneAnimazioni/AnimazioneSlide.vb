@@ -608,20 +608,23 @@ Namespace GestioneAnimazioni
                 Cambia2 = 15
                 Dim temp_avanza As Integer = 0
 
-                ' The next index wraps on its own, so the secondary image after the last slide is
-                ' the first one.
+                If m_avanza > m_sequenza.Length - 1 Then
+                    m_avanza = 0
+                End If
+
+                ' The next index is worked out from the wrapped one and wraps on its own, so the
+                ' secondary image after the last slide is the first one.
                 temp_avanza = m_avanza + 1
                 If temp_avanza > m_sequenza.Length - 1 Then
                     temp_avanza = 0
                 End If
 
-                If m_avanza > m_sequenza.Length - 1 Then
-                    m_avanza = 0
-                End If
-
 
                 Dim temp_seq() As String = m_sequenza(m_avanza).Split("_")
                 Dim temp_seq1() As String = m_sequenza(temp_avanza).Split("_")
+                ' A next entry without its three parts gives no secondary image: the current one
+                ' stands in for it.
+                If temp_seq1.Length <> 3 Then temp_seq1 = temp_seq
 
 
                 'Correggo poichà il file degli orari usa nomi diversi 
@@ -639,8 +642,7 @@ Namespace GestioneAnimazioni
 
                     'Cambio l'immagine della slide
                     p_gestore.GestInterfacce.Slide.CambiaImmagine(path)
-                    ' Only the current entry is checked for three parts; the secondary entry's
-                    ' duration is read but not used.
+                    ' The secondary entry's duration is read but not used.
                     p_gestore.GestInterfacce.Slide.CambiaImmagineSecondaria(path1)
 
                 End If
@@ -738,18 +740,19 @@ Namespace GestioneAnimazioni
                 Cambia3 = 15
                 Dim temp_avanza As Integer = 0
 
+                If m_avanza > m_sequenza.Length - 1 Then
+                    m_avanza = 0
+                End If
+
                 temp_avanza = m_avanza + 1
                 If temp_avanza > m_sequenza.Length - 1 Then
                     temp_avanza = 0
                 End If
 
-                If m_avanza > m_sequenza.Length - 1 Then
-                    m_avanza = 0
-                End If
-
 
                 Dim temp_seq() As String = m_sequenza(m_avanza).Split("_")
                 Dim temp_seq1() As String = m_sequenza(temp_avanza).Split("_")
+                If temp_seq1.Length <> 3 Then temp_seq1 = temp_seq
 
 
                 'Correggo poichà il file degli orari usa nomi diversi 
