@@ -337,9 +337,9 @@ Public Class GestoreClassi
     End Sub
     ''' <summary>
     ''' Refresh path. m_aggiornamento is set True before AvvioPrincipale runs, so for layouts 1, 2
-    ''' and 4 the existing page, feed reader, info reader and queue objects are kept and only slide
-    ''' content is rebuilt. Layout 0 runs the loading sequence on the UI thread, while layouts 1 and
-    ''' 2 run it on a worker so the current page stays on screen.
+    ''' and 4 the existing page and queue objects are kept, the feed and info readers released
+    ''' here are made anew, and slide content is rebuilt. Layout 0 runs the loading sequence on the
+    ''' UI thread, while layouts 1 and 2 run it on a worker so the current page stays on screen.
     ''' </summary>
     Private Sub SecondaFaseAggiornamento()
         Dim mn As String = System.Reflection.MethodBase.GetCurrentMethod().Name
@@ -355,6 +355,9 @@ Public Class GestoreClassi
             If m_g_rss IsNot Nothing Then
                 m_g_rss.Dispose()
             End If
+            m_g_rss = Nothing
+            ' Its refresh timer goes with it; AvvioPrincipale starts a new one for the new reader.
+            If m_timer_rss IsNot Nothing Then m_timer_rss.Stop()
 
             If Not m_g_slide Is Nothing Then
                 m_g_slide.Dispose()
@@ -369,6 +372,7 @@ Public Class GestoreClassi
             If m_g_info IsNot Nothing Then
                 m_g_info.Dispose()
             End If
+            m_g_info = Nothing
 
 
             m_aggiornamento = True
@@ -651,7 +655,7 @@ Public Class GestoreClassi
                     Case 4
                         m_g_interfacce.Layout5.CaricaPageRss()
                 End Select
-                If Not m_aggiornamento Then
+                If m_g_rss Is Nothing Then
                     'carico le notizie
                     m_g_rss = New GestoreContenutiEsterni.RSS
                 End If
@@ -663,7 +667,7 @@ Public Class GestoreClassi
                     m_g_interfacce.Layout1.AdattaDimensione()
                 Case 1
                     m_g_interfacce.Layout2.CaricaPageInfo()
-                    If Not m_aggiornamento Then
+                    If m_g_info Is Nothing Then
                         m_g_info = New GestoreContenutiEsterni.Info
                     End If
                     m_g_interfacce.Layout2.AdattaDimensione()
@@ -688,10 +692,12 @@ Public Class GestoreClassi
 
                 Case 2
                     ' Layouts 2 and 3 ignore the Eliminacode setting and always use Eliminacode3
-                    ' with AvanzaNumeroRete.
-                    m_eliminacode3 = New Eliminacode3
-                    AddHandler m_eliminacode3.ev_avanza, AddressOf m_g_interfacce.Layout3.AvanzaNumeroRete
-                    m_eliminacode3.Avvia()
+                    ' with AvanzaNumeroRete; a refresh keeps the one made at the first start.
+                    If Not m_aggiornamento Then
+                        m_eliminacode3 = New Eliminacode3
+                        AddHandler m_eliminacode3.ev_avanza, AddressOf m_g_interfacce.Layout3.AvanzaNumeroRete
+                        m_eliminacode3.Avvia()
+                    End If
                 Case 3
                     m_eliminacode3 = New Eliminacode3
                     AddHandler m_eliminacode3.ev_avanza, AddressOf m_g_interfacce.Layout4.AvanzaNumeroRete
@@ -964,6 +970,11 @@ Public Class GestoreClassi
                 m_eliminacode3.Dispose()
             End If
             m_eliminacode3 = Nothing
+
+            If m_g_info IsNot Nothing Then
+                m_g_info.Dispose()
+            End If
+            m_g_info = Nothing
 
             If Not m_timer_rss Is Nothing Then
                 m_timer_rss.Stop()

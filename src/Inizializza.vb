@@ -191,7 +191,7 @@ Public Class Inizializza
                     End If
                     If Not System.IO.File.Exists(PercorsoAudioZip) Then
                         If Not m_no_interfaccia Then
-                            Generale.p_gestore.GestInterfacce.Caricamento.ScriviOperazione("Download " & Generale.p_gestore.Componenti.Componente(GestioneDati.Fissi.Componenti.e_componenti.e_audio_zip))
+                            Generale.p_gestore.GestInterfacce.Caricamento.ScriviOperazione("Download " & System.IO.Path.GetFileName(PercorsoAudioZip))
                         End If
 
                         Web.DownloadFile(PercorsoServer, PercorsoAudioZip, BradeNor.Comunicazione.Web.e_server.e_archivioop, True, Nothing)

@@ -407,8 +407,9 @@ Public Class Layout2
         Dim s_metodo As String = m_nomeclasse + "." + NOME_FUNZIONE
         Try
             ' Invoke waits until LeggiTesto has run on the UI thread, so m_aggiorna.Testo is read
-            ' only after that. This method may be called from a thread other than the UI one.
-            txtNumero.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Send, New d_aggiorna(AddressOf m_aggiorna.LeggiTesto))
+            ' only after that. This method may be called from a thread other than the UI one. At
+            ' Normal priority the read comes after an update the previous advance still has queued.
+            txtNumero.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna.LeggiTesto))
             ' Val returns 0 for non-numeric text. Stepping wraps within 0 to 99, so back from 00
             ' gives 99.
             Dim i_numero As Integer = Val(m_aggiorna.Testo)

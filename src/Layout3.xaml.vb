@@ -266,6 +266,7 @@ Partial Public Class Layout3
                     pagine(i_sc) = Nothing
                 End If
             Next
+            m_slide = Nothing : m_news = Nothing : m_meteo = Nothing : m_oroscopo = Nothing : m_video = Nothing
             Me.fraSlide.Content = Nothing
             Dim slide As Nuvola
             slide = Generale.p_gestore.GestInterfacce.CreaPagina(GestoreInterfacce.e_interfaccia.e_nuvola)
@@ -360,10 +361,10 @@ Partial Public Class Layout3
             Dim tempo As Integer = Generale.p_gestore.Imp.ScriviNumero
 
             If Not _no_suono Then EseguiSuono(numeri_elim)
-            ' The sound starts before the text changes. BeginInvoke queues the update on the
-            ' panel's dispatcher, so this method can be called from a non-UI thread and returns
-            ' before the text is redrawn.
-            wrpNumeri.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna2.AggiornaTesto))
+            ' The sound starts before the text changes. Invoke runs the update on the panel's
+            ' dispatcher, so this method can be called from a non-UI thread, and waits for it, so
+            ' the next call cannot replace the numbers before they are shown.
+            wrpNumeri.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna2.AggiornaTesto))
         Catch ex As Exception
             Dim errore As New Comunicazione.Errori
             errore.RegistraErrore(ex.ToString, NomeCompleto)

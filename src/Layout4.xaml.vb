@@ -81,6 +81,9 @@ Public Class Layout4
 
             Dim larghezza As Double = Generale.p_gestore.Globali.LarghezzaRisoluzione
             Dim altezza As Double = Generale.p_gestore.Globali.AltezzaRisoluzione
+            ' The ticker frame scaled from the 768x1024 design to the screen, as in Layout5.
+            m_altezza_RSS = altezza * fraRSS.Height / 1024
+            m_larghezza_RSS = larghezza * fraRSS.Width / 768
 
             'se visualizza rss_2.0
             m_sw_rss = _visualizza_rss
@@ -161,8 +164,6 @@ Public Class Layout4
         Dim nome_funzione As String = m_nomeclasse & "." & nm
 
         Try
-            ' Same object, not a copy: a second call before the queued update runs replaces what
-            ' that update will read.
             Dim local_numeri As GestioneDati.NumeriEliminacodeComplesso = _numeri
 
             m_aggiorna3.Numeri = local_numeri
@@ -175,9 +176,10 @@ Public Class Layout4
             End If
 
 
-            ' Queued on the panel's dispatcher so the update runs on the UI thread even when this
-            ' is called from another thread.
-            wrpNumeri.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna3.AggiornaTesto))
+            ' Run on the panel's dispatcher so the update runs on the UI thread even when this is
+            ' called from another thread; Invoke waits for it, so the next call cannot replace the
+            ' numbers before they are shown.
+            wrpNumeri.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna3.AggiornaTesto))
 
 
         Catch ex As Exception

@@ -119,6 +119,7 @@ Public Class Layout5
                     aggetti(i) = Nothing
                 End If
             Next
+            m_slide = Nothing : m_news = Nothing : m_meteo = Nothing : m_oroscopo = Nothing : m_video = Nothing
             ' The slide frame is emptied before the placeholder page is loaded into it.
             fraSlide.Content = Nothing
 
@@ -429,7 +430,8 @@ Public Class Layout5
 
         Try
             ' recupera numero attuale
-            Me.txtNumero.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Send, New d_aggiorna(AddressOf m_aggiorna.LeggiTesto))
+            ' At Normal priority the read comes after an update the previous advance still has queued.
+            Me.txtNumero.Dispatcher.Invoke(Windows.Threading.DispatcherPriority.Normal, New d_aggiorna(AddressOf m_aggiorna.LeggiTesto))
             Dim numero As Integer = Val(m_aggiorna.Testo)
             If _indietro Then
                 numero -= 1

@@ -75,7 +75,7 @@ Namespace GestoreContenutiEsterni
         EntryPoint:="SetProcessWorkingSetSize", CharSet:=Runtime.InteropServices.CharSet.Auto,
         SetLastError:=True)>
         Private Shared Function SetProcessWorkingSetSize(ByVal procHandle As IntPtr,
-                                                         ByVal min As Integer, ByVal max As Integer) _
+                                                         ByVal min As IntPtr, ByVal max As IntPtr) _
                                                       As Boolean
         End Function
     End Class

@@ -174,25 +174,27 @@ Namespace GestoreContenutiEsterni
                 'controllo se esiste il file
                 If IO.File.Exists(m_tmp_perc) Then
                     'apro lo stream.
-                    Dim reader As New IO.FileStream(m_tmp_perc, IO.FileMode.Open)
-                    'devo controllare se l'xml inizia correttamente.
-                    Dim inizio1 As String = "<?xml version=""1.0"""
-                    Dim inizio2 As String = "<rss"
-                    Dim d_stringa As String = ""
-                    For i As Integer = 0 To inizio1.Length - 1
-                        ' Seeking 0 from Current leaves the position where it is, so bytes are
-                        ' read in sequence.
-                        reader.Seek(0, IO.SeekOrigin.Current)
-                        Dim d_char As Char = Convert.ToChar(reader.ReadByte())
-                        d_stringa = d_stringa & d_char
-                    Next
-                    reader.Close()
-                    ' File.Copy without overwrite fails on an existing target, hence the delete
-                    ' first. File.Delete does not throw when the file is missing.
-                    If inizio1 = d_stringa Or Mid(d_stringa, 1, inizio2.Length) = inizio2 Then
-                        IO.File.Delete(m_perc)
-                        IO.File.Copy(m_tmp_perc, m_perc)
-                    End If
+                    ' Using closes the stream when a short file makes the read below throw.
+                    Using reader As New IO.FileStream(m_tmp_perc, IO.FileMode.Open)
+                        'devo controllare se l'xml inizia correttamente.
+                        Dim inizio1 As String = "<?xml version=""1.0"""
+                        Dim inizio2 As String = "<rss"
+                        Dim d_stringa As String = ""
+                        For i As Integer = 0 To inizio1.Length - 1
+                            ' Seeking 0 from Current leaves the position where it is, so bytes are
+                            ' read in sequence.
+                            reader.Seek(0, IO.SeekOrigin.Current)
+                            Dim d_char As Char = Convert.ToChar(reader.ReadByte())
+                            d_stringa = d_stringa & d_char
+                        Next
+                        reader.Close()
+                        ' File.Copy without overwrite fails on an existing target, hence the delete
+                        ' first. File.Delete does not throw when the file is missing.
+                        If inizio1 = d_stringa Or Mid(d_stringa, 1, inizio2.Length) = inizio2 Then
+                            IO.File.Delete(m_perc)
+                            IO.File.Copy(m_tmp_perc, m_perc)
+                        End If
+                    End Using
                 End If
             Catch ex As Exception
                 Dim obj As New Comunicazione.Errori
