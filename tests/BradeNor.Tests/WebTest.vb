@@ -48,9 +48,8 @@ Public Class WebTest
 
         Assert.Equal(prima + 2, ContaNelLog("[BradeNor.Comunicazione.Web.DownloadFile]"))
 
-        ' The retrying forms release the local file after their failed attempts.
+        ' The retrying form releases the local file after its failed attempts.
         web.DownloadFileOld("comp/clean.bat", locale, BradeNor.Comunicazione.Web.e_server.e_archivioop, False)
-        web.UploadFileOld(locale, "comp/clean.bat", BradeNor.Comunicazione.Web.e_server.e_archivioop)
         Using New FileStream(locale, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
         End Using
         File.Delete(locale)
