@@ -95,7 +95,7 @@ Public Class Sincronizzazione
         Dim metodo As String = System.Reflection.MethodBase.GetCurrentMethod().Name
         Dim nomefunzione As String = m_nomeclasse & "." & metodo
 
-        Dim str() As String = {"Pal", "Sch"}
+        Dim nomi_xml() As String = {"Pal", "Sch"}
         Dim str_tipi() As String = {"Off", "Ser", "Com"}
         Dim str_tipi_desc() As String = {"Offerte", "Servizi", "Comunicazioni"}
         Try
@@ -109,9 +109,9 @@ Public Class Sincronizzazione
 
 
             Dim PI As String = Generale.p_gestore.DatiLicenza.PI + Generale.p_gestore.DatiLicenza.NumeroLic
-            Dim AOP As String = "licenze"
-            Dim Cliente As String = "Slide"
-            Dim Dati As String = "Dati"
+            Dim CartellaLicenze As String = "licenze"
+            Dim CartellaSlide As String = "Slide"
+            Dim CartellaDati As String = "Dati"
 
             Dim perc_locale As String = Generale.p_gestore.Percorsi.Slide
             Dim percS_locale As String = Generale.p_gestore.Percorsi.System
@@ -129,7 +129,7 @@ Public Class Sincronizzazione
 
                         Dim tipo As String = str_tipi(i)
                         Dim id As String = _lisid.Item(CType(i, ListID.e_tipo), j)
-                        pis = {AOP, PI, Cliente, tipo, id}
+                        pis = {CartellaLicenze, PI, CartellaSlide, tipo, id}
                         ' For example, with PI "123" and licence "4", id "7" of type Off is
                         ' fetched from licenze/1234/Slide/Off/7.png.
                         Percorso = String.Format("{0}/{1}/{2}/{3}/{4}.png", pis)
@@ -147,11 +147,11 @@ Public Class Sincronizzazione
                 Next i
 
                 ' Pal.xml and Sch.xml are fetched after the images into the System folder.
-                For h = 0 To str.Length - 1
+                For h = 0 To nomi_xml.Length - 1
 
-                    pis = {AOP, PI, Dati, str(h)}
+                    pis = {CartellaLicenze, PI, CartellaDati, nomi_xml(h)}
                     Percorso = String.Format("{0}/{1}/{2}/{3}.xml", pis)
-                    pis = {percS_locale, str(h)}
+                    pis = {percS_locale, nomi_xml(h)}
                     Name = String.Format("{0}/{1}.xml", pis)
                     downl.DownloadFile(Percorso, Name, Web.e_server.e_archivioop, False, Nothing)
 
@@ -159,10 +159,10 @@ Public Class Sincronizzazione
 
                 ' The shared sos image comes from the common sosp folder and is stored with the
                 ' Com images.
-                Dim soscart As String = "sos"
-                pis = {AOP, "sosp", soscart}
+                Dim nome_sos As String = "sos"
+                pis = {CartellaLicenze, "sosp", nome_sos}
                 Percorso = String.Format("{0}/{1}/{2}.png", pis)
-                pis = {perc_locale, str_tipi(2), soscart}
+                pis = {perc_locale, str_tipi(2), nome_sos}
                 Name = String.Format("{0}{1}/{2}.png", pis)
                 downl.DownloadFile(Percorso, Name, Web.e_server.e_archivioop, False, Nothing)
 
@@ -205,10 +205,10 @@ Public Class Sincronizzazione
             ' check reads false. e_non_letto: the file is rebuilt with all flags at 0 and
             ' uploaded. e_aggiunto: the server's file, with this device's rec added at 0, is
             ' uploaded. e_falso: nothing is written.
-            Dim Locdoc As Sincronizzazione.e_lettura = LeggiSwModifica(PercorsoArchivio, NomeFile)
+            Dim esito_lettura As Sincronizzazione.e_lettura = LeggiSwModifica(PercorsoArchivio, NomeFile)
             Dim doc As XDocument = Nothing
 
-            Select Case Locdoc
+            Select Case esito_lettura
 
                 Case Sincronizzazione.e_lettura.e_vero
                     doc = XDocument.Load(NomeFile)
@@ -219,7 +219,7 @@ Public Class Sincronizzazione
 
             End Select
 
-            If Locdoc = Sincronizzazione.e_lettura.e_non_letto Or Locdoc = Sincronizzazione.e_lettura.e_vero Or Locdoc = Sincronizzazione.e_lettura.e_aggiunto Then
+            If esito_lettura = Sincronizzazione.e_lettura.e_non_letto Or esito_lettura = Sincronizzazione.e_lettura.e_vero Or esito_lettura = Sincronizzazione.e_lettura.e_aggiunto Then
 
                 ' If RicreaFileMod failed, doc is Nothing and nothing is saved. Any local file
                 ' left from an earlier run is still uploaded.
@@ -253,22 +253,22 @@ Public Class Sincronizzazione
 
                 ' A file that is missing or unreadable ends here as e_non_letto, and the caller
                 ' then rebuilds it. A server that cannot be reached gives e_falso.
-                Dim DocVer As XDocument = XDocument.Load(perc)
+                Dim doc_archivio As XDocument = XDocument.Load(perc)
                 ' A NumMAC beyond the rec elements: the missing ones are added at 0, and the other
                 ' devices' flags are kept.
-                Dim numero_rec As Integer = DocVer.Descendants("mod").Elements("rec").Count
+                Dim numero_rec As Integer = doc_archivio.Descendants("mod").Elements("rec").Count
                 If numero_rec <= CInt(Generale.p_gestore.DatiLicenza.NumMAC) Then
                     For i As Integer = numero_rec To CInt(Generale.p_gestore.DatiLicenza.NumMAC)
-                        DocVer.Descendants("mod").ElementAt(0).Add(New XElement("rec", 0))
+                        doc_archivio.Descendants("mod").ElementAt(0).Add(New XElement("rec", 0))
                     Next
-                    DocVer.Save(nome)
+                    doc_archivio.Save(nome)
                     Return e_lettura.e_aggiunto
                 End If
-                Dim valore As String = DocVer.Descendants("mod").Elements("rec").ElementAt(CInt(Generale.p_gestore.DatiLicenza.NumMAC)).Value
+                Dim valore As String = doc_archivio.Descendants("mod").Elements("rec").ElementAt(CInt(Generale.p_gestore.DatiLicenza.NumMAC)).Value
 
                 ' Only the exact text "1" counts as pending. Any other value returns e_falso.
                 If (valore = "1") Then
-                    DocVer.Save(nome)
+                    doc_archivio.Save(nome)
                     Return e_lettura.e_vero
                 End If
 
@@ -327,8 +327,8 @@ Public Class Sincronizzazione
 
         Dim metodo As String = System.Reflection.MethodBase.GetCurrentMethod().Name
         Dim nomefunzione As String = m_nomeclasse & "." & metodo
-        Dim datetmpT_tmp As DateTime
-        Dim datetmpT_pal As DateTime
+        Dim data_tmp As DateTime
+        Dim data_pal As DateTime
 
         Try
             Dim doc_date_tmp As XDocument = Nothing
@@ -348,24 +348,24 @@ Public Class Sincronizzazione
                 Try
                     ' If the downloaded file is missing, doc_date_tmp is Nothing. This access then
                     ' throws, and the catch returns e_minore.
-                    Dim datasyncT_tmp As String = doc_date_tmp.Descendants("pal").@DaSync
-                    Dim datasyncT As String = doc_date_pal.Descendants("pal").@DaSync
+                    Dim datasync_tmp As String = doc_date_tmp.Descendants("pal").@DaSync
+                    Dim datasync_pal As String = doc_date_pal.Descendants("pal").@DaSync
 
                     ' Dots become colons so that a time such as 10.30.00 parses. An empty or
                     ' unparsable date stays DateTime.MinValue, so two missing dates compare as
                     ' e_coincide.
-                    If datasyncT_tmp IsNot Nothing AndAlso datasyncT_tmp <> "" Then
-                        datasyncT_tmp = datasyncT_tmp.Replace(".", ":")
-                        DateTime.TryParse(datasyncT_tmp, datetmpT_tmp)
+                    If datasync_tmp IsNot Nothing AndAlso datasync_tmp <> "" Then
+                        datasync_tmp = datasync_tmp.Replace(".", ":")
+                        DateTime.TryParse(datasync_tmp, data_tmp)
 
                     End If
 
-                    If datasyncT IsNot Nothing AndAlso datasyncT <> "" Then
-                        datasyncT = datasyncT.Replace(".", ":")
-                        DateTime.TryParse(datasyncT, datetmpT_pal)
+                    If datasync_pal IsNot Nothing AndAlso datasync_pal <> "" Then
+                        datasync_pal = datasync_pal.Replace(".", ":")
+                        DateTime.TryParse(datasync_pal, data_pal)
                     End If
 
-                    Dim diff As TimeSpan = datetmpT_tmp - datetmpT_pal
+                    Dim diff As TimeSpan = data_tmp - data_pal
 
                     If diff.Ticks = 0 Then Return e_confronto.e_coincide
                     If diff.Ticks > 0 Then Return e_confronto.e_maggiore
@@ -440,20 +440,20 @@ Public Class Sincronizzazione
                 Dim daunis(count - 1) As String
 
                 For j As Integer = 0 To count - 1
-                    Dim _daUni As String = docUp.Descendants("pal").Elements(tipi(i)).Elements("rec").ElementAt(j).@DaUni
-                    daunis(j) = _daUni
+                    Dim dauni As String = docUp.Descendants("pal").Elements(tipi(i)).Elements("rec").ElementAt(j).@DaUni
+                    daunis(j) = dauni
                 Next
 
                 Dim countDown As Integer = docDown.Descendants("pal").Elements(tipi(i)).Elements("rec").Count
 
                 For h As Integer = 0 To countDown - 1
 
-                    Dim _daUni As String = docDown.Descendants("pal").Elements(tipi(i)).Elements("rec").ElementAt(h).@DaUni
-                    If forza Then _daUni = "no"
+                    Dim dauni As String = docDown.Descendants("pal").Elements(tipi(i)).Elements("rec").ElementAt(h).@DaUni
+                    If forza Then dauni = "no"
 
                     ' A rec without DaUni gives Nothing, which matches any local rec that also
                     ' lacks DaUni.
-                    If Array.IndexOf(daunis, _daUni) = -1 Then
+                    If Array.IndexOf(daunis, dauni) = -1 Then
 
                         Dim num As String = docDown.Descendants("pal").Elements(tipi(i)).Elements("rec").ElementAt(h).@Num
                         lisid.Add(CType(i, ListID.e_tipo), num)
@@ -515,12 +515,12 @@ Public Class Sincronizzazione
 
             If confr = e_confronto.e_maggiore Or confr = e_confronto.e_fallito Then
 
-                Dim err As Boolean = False
+                Dim forza As Boolean = False
                 ' With no local schedule, nothing can be compared by ID, so every image is
                 ' requested.
-                If confr = e_confronto.e_fallito Then err = True
+                If confr = e_confronto.e_fallito Then forza = True
 
-                Dim lisid As ListID = ConfrontaID(err, False)
+                Dim lisid As ListID = ConfrontaID(forza, False)
 
                 DownloadSlide(lisid)
 

@@ -38,28 +38,28 @@ Public Class Web
         Dim bisogna_riprovare = False
 
         Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
-        For index_alfa = 0 To 1
+        For tentativo = 0 To 1
             Dim Risposta As FtpWebResponse = Nothing
             Dim F_Download As FileStream = Nothing
             Dim stream_interno As System.IO.Stream = Nothing
             Try
-                Dim vind As Char = Path.AltDirectorySeparatorChar
+                Dim separatore As Char = Path.AltDirectorySeparatorChar
                 Dim max As Long
                 If _avanzamento Then
                     ' The size is only needed for percentages. GrandezzaFile returns 0 when it
                     ' cannot read the size.
                     max = GrandezzaFile(_addr, _e_cred)
                 End If
-                Dim finfini As FileInfo = New FileInfo(_percfile)
-                Dim ind As String = "ftp://" + cred.Percorso + vind + _addr
-                Dim bas As String = "ftp://"
-                If ind.Substring(0, 6) <> bas Then
-                    ind = bas + ind
+                Dim file_locale As FileInfo = New FileInfo(_percfile)
+                Dim indirizzo As String = "ftp://" + cred.Percorso + separatore + _addr
+                Dim prefisso As String = "ftp://"
+                If indirizzo.Substring(0, prefisso.Length) <> prefisso Then
+                    indirizzo = prefisso + indirizzo
                 End If
                 ' Backslashes in the stored path or in _addr become forward slashes, so the FTP
                 ' URI keeps its segments.
-                ind = ind.Replace("\", "/")
-                FtpServer = WebRequest.Create(ind)
+                indirizzo = indirizzo.Replace("\", "/")
+                FtpServer = WebRequest.Create(indirizzo)
                 FtpServer.Credentials = New NetworkCredential(cred.User, cred.Password)
                 FtpServer.Method = WebRequestMethods.Ftp.DownloadFile
                 ' A new connection for each request, passive mode, and no proxy, so the request
@@ -69,7 +69,7 @@ Public Class Web
                 FtpServer.Proxy = Nothing
                 ' FileMode.Create truncates an existing local file before the server answers. A
                 ' retry starts again from an empty file.
-                F_Download = New FileStream(finfini.FullName, FileMode.Create, FileAccess.Write)
+                F_Download = New FileStream(file_locale.FullName, FileMode.Create, FileAccess.Write)
                 Risposta = FtpServer.GetResponse()
                 stream_interno = Risposta.GetResponseStream
                 Dim buffer As Byte() = New Byte(1023) {}
@@ -88,11 +88,11 @@ Public Class Web
                     ' With no size (0) there is no percentage to give: only the end, at 100.
                     If _avanzamento And max > 0 Then
                         ' Example: 51200 bytes of a 102400-byte file gives 50.
-                        Dim VARPERCINT = byte_trasferiti * 100 / max
-                        VARPERCINT = Int(VARPERCINT)
-                        If VARPERCINT <> perc_att Then
-                            perc_att = CInt(VARPERCINT)
-                            RaiseEvent ev_avanza(100, VARPERCINT)
+                        Dim percentuale = byte_trasferiti * 100 / max
+                        percentuale = Int(percentuale)
+                        If percentuale <> perc_att Then
+                            perc_att = CInt(percentuale)
+                            RaiseEvent ev_avanza(100, percentuale)
                         End If
                     End If
                 Loop
@@ -133,81 +133,65 @@ Public Class Web
         Dim Risposta As FtpWebResponse = Nothing
         Dim tag As String = Reflection.MethodBase.GetCurrentMethod.Name
         Dim descrizione_errore As String = Me.m_nomeclasse & "." & tag
-        Dim numerosi As Integer = 0
-        Dim mystr As String = 0
+        Dim tentativi As Integer = 0
         Try
-            Dim vind As Char = Path.DirectorySeparatorChar
+            Dim separatore As Char = Path.DirectorySeparatorChar
 
-            Dim bened As Boolean = False
+            Dim completato As Boolean = False
             Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
             Dim max As Long
             Do
                 Try
-                    Dim str_conta As String
-                    Dim contatore As Integer = 1
-                    str_conta = contatore
                     If _avanzamento Then
                         max = GrandezzaFile(_addr, _e_cred)
                     End If
-                    str_conta = 2
 
-
-                    Dim finfini As FileInfo = New FileInfo(_percfile)
-                    str_conta = 3
+                    Dim file_locale As FileInfo = New FileInfo(_percfile)
                     ' DirectorySeparatorChar is a backslash on Windows. The Replace turns it into
                     ' a URI slash.
-                    FtpServer = WebRequest.Create(("ftp://" + cred.Percorso + vind + _addr).Replace("\"c, "/"c))
+                    FtpServer = WebRequest.Create(("ftp://" + cred.Percorso + separatore + _addr).Replace("\"c, "/"c))
                     FtpServer.Credentials = New NetworkCredential(cred.User, cred.Password)
                     FtpServer.Method = WebRequestMethods.Ftp.DownloadFile
                     FtpServer.KeepAlive = False
-                    str_conta = 4
-                    F_Download = New FileStream(finfini.FullName, FileMode.Create, FileAccess.Write)
-                    str_conta = 5
+                    F_Download = New FileStream(file_locale.FullName, FileMode.Create, FileAccess.Write)
                     Risposta = FtpServer.GetResponse()
-                    str_conta = 6
-                    Dim VARSTREAM As System.IO.Stream = Risposta.GetResponseStream()
-                    str_conta = 7
+                    Dim stream_risposta As System.IO.Stream = Risposta.GetResponseStream()
                     Dim buffer As Byte() = New Byte(1023) {}
-                    str_conta = 8
-                    Dim bytesRead As Integer = VARSTREAM.Read(buffer, 0, 1024)
+                    Dim bytesRead As Integer = stream_risposta.Read(buffer, 0, 1024)
                     Dim byte_trasf As Integer = 0
-                    str_conta = 9
                     Do While (bytesRead <> 0)
                         F_Download.Write(buffer, 0, bytesRead)
                         byte_trasf += bytesRead
-                        bytesRead = VARSTREAM.Read(buffer, 0, 1024)
+                        bytesRead = stream_risposta.Read(buffer, 0, 1024)
                         If _avanzamento Then
                             RaiseEvent ev_avanza(max, byte_trasf)
                         End If
                     Loop
-                    str_conta = 10
                     F_Download.Close()
-                    VARSTREAM.Close()
-                    str_conta = 11
+                    stream_risposta.Close()
                     Risposta.Close()
-                    str_conta = 12
 
-                    bened = True
+                    completato = True
                 Catch ex As Exception
                     ' The counter rises to 6 before this branch is taken, so there are 7 attempts
                     ' in all.
-                    If numerosi > 5 Then
+                    If tentativi > 5 Then
                         Dim newEr As Errori = New Errori
-                        newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & numerosi, descrizione_errore)
-                        bened = True
+                        newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & tentativi, descrizione_errore)
+                        completato = True
                     Else
-                        numerosi += 1
-                        bened = False
+                        tentativi += 1
+                        completato = False
                     End If
                 Finally
                     ' A failed attempt releases the local file and the reply before the next one.
                     If F_Download IsNot Nothing Then F_Download.Close()
                     If Risposta IsNot Nothing Then Risposta.Close()
                 End Try
-            Loop Until bened
+            Loop Until completato
         Catch ex As Exception
             Dim newEr As Errori = New Errori
-            newEr.RegistraErrore("fuori: " & ex.ToString & vbNewLine & "Numero Tentativi: " & numerosi, descrizione_errore)
+            newEr.RegistraErrore("fuori: " & ex.ToString & vbNewLine & "Numero Tentativi: " & tentativi, descrizione_errore)
         End Try
 
     End Sub
@@ -222,18 +206,18 @@ Public Class Web
 
         Dim bisogna_riprovare = False
         Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
-        For index_alfa = 0 To 1
+        For tentativo = 0 To 1
             Dim Str As FileStream = Nothing
             Dim ReqStream As Stream = Nothing
             Try
-                Dim vind As Char = Path.AltDirectorySeparatorChar
+                Dim separatore As Char = Path.AltDirectorySeparatorChar
                 Dim newInfo As FileInfo = New FileInfo(_percfile)
-                Dim ind As String = "ftp://" + cred.Percorso + vind + _addr
-                Dim bas As String = "ftp://"
-                If ind.Substring(0, 6) <> bas Then
-                    ind = bas + ind
+                Dim indirizzo As String = "ftp://" + cred.Percorso + separatore + _addr
+                Dim prefisso As String = "ftp://"
+                If indirizzo.Substring(0, prefisso.Length) <> prefisso Then
+                    indirizzo = prefisso + indirizzo
                 End If
-                Dim FTPServer As FtpWebRequest = WebRequest.Create(ind)
+                Dim FTPServer As FtpWebRequest = WebRequest.Create(indirizzo)
                 FTPServer.Credentials = New NetworkCredential(cred.User, cred.Password)
                 FTPServer.Method = WebRequestMethods.Ftp.UploadFile
                 FTPServer.KeepAlive = False
@@ -247,10 +231,8 @@ Public Class Web
 
                 Dim buffer As Byte() = New Byte(1023) {}
                 Dim bytesletti As Int32 = 0
-                Dim bytesTotali As Double = 0
                 bytesletti = Str.Read(buffer, 0, buffer.Length)
                 Do While bytesletti <> 0
-                    bytesTotali += bytesletti
                     ReqStream.Write(buffer, 0, bytesletti)
                     bytesletti = Str.Read(buffer, 0, buffer.Length)
                 Loop
@@ -283,31 +265,28 @@ Public Class Web
     Public Sub UploadFileOld(_percfile As String, _addr As String, _e_cred As e_server)
         Dim tag As String = Reflection.MethodBase.GetCurrentMethod.Name
         Dim descrizione_errore As String = Me.m_nomeclasse & "." & tag
-        Dim numerosi As Integer = 0
+        Dim tentativi As Integer = 0
         Try
-            Dim vind As Char = Path.DirectorySeparatorChar
+            Dim separatore As Char = Path.DirectorySeparatorChar
 
-            Dim bened As Boolean = False
+            Dim completato As Boolean = False
             Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
             Do
                 Dim Str As FileStream = Nothing
                 Dim ReqStream As Stream = Nothing
                 Try
                     Dim newInfo As FileInfo = New FileInfo(_percfile)
-                    Dim FTPServer As FtpWebRequest = WebRequest.Create("ftp://" + cred.Percorso + vind + _addr)
+                    Dim FTPServer As FtpWebRequest = WebRequest.Create("ftp://" + cred.Percorso + separatore + _addr)
                     FTPServer.Credentials = New NetworkCredential(cred.User, cred.Password)
                     FTPServer.Method = WebRequestMethods.Ftp.UploadFile
                     FTPServer.KeepAlive = False
 
-                    Dim buffer As Byte() = New Byte(CInt(newInfo.Length)) {}
 
                     Str = newInfo.OpenRead()
                     ReqStream = FTPServer.GetRequestStream()
                     Dim buffer2 As Byte() = New Byte(1023) {}
-                    Dim quanti As Integer = 0
                     Dim bytes_letti As Integer = Str.Read(buffer2, 0, buffer2.Length)
                     Do While bytes_letti <> 0
-                        quanti += bytes_letti
                         ReqStream.Write(buffer2, 0, bytes_letti)
                         bytes_letti = Str.Read(buffer2, 0, buffer2.Length)
                     Loop
@@ -319,25 +298,25 @@ Public Class Web
                     Dim risposta_ftp As FtpWebResponse = FTPServer.GetResponse()
 
                     risposta_ftp.Close()
-                    bened = True
+                    completato = True
                 Catch ex As Exception
-                    If numerosi > 5 Then
+                    If tentativi > 5 Then
                         Dim newEr As Errori = New Errori
-                        newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & numerosi, descrizione_errore)
-                        bened = True
+                        newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & tentativi, descrizione_errore)
+                        completato = True
                     Else
-                        numerosi += 1
-                        bened = False
+                        tentativi += 1
+                        completato = False
                     End If
                 Finally
                     ' Both streams are closed on every path, before a retry or return.
                     If Str IsNot Nothing Then Str.Close()
                     If ReqStream IsNot Nothing Then ReqStream.Close()
                 End Try
-            Loop Until bened
+            Loop Until completato
         Catch ex As Exception
             Dim newEr As Errori = New Errori
-            newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & numerosi, descrizione_errore)
+            newEr.RegistraErrore(ex.ToString & vbNewLine & "Numero Tentativi: " & tentativi, descrizione_errore)
         End Try
     End Sub
     ''' <summary>
@@ -352,17 +331,17 @@ Public Class Web
         Dim bisogna_riprovare As Boolean = False
         Dim cred As BradeNor.GestioneDati.Credenziali = Generale.p_gestore.Arch_Credenziali.LeggiCredenziali(_e_cred)
         GrandezzaFile = 0
-        For index_alfa = 0 To 1
+        For tentativo = 0 To 1
             Risposta = Nothing
             Try
-                Dim vind As Char = Path.DirectorySeparatorChar
-                Dim ind As String = "ftp://" + cred.Percorso + vind + _addr
-                Dim bas As String = "ftp://"
-                If ind.Substring(0, 6) <> bas Then
-                    ind = bas + ind
+                Dim separatore As Char = Path.DirectorySeparatorChar
+                Dim indirizzo As String = "ftp://" + cred.Percorso + separatore + _addr
+                Dim prefisso As String = "ftp://"
+                If indirizzo.Substring(0, prefisso.Length) <> prefisso Then
+                    indirizzo = prefisso + indirizzo
                 End If
-                ind = ind.Replace("\", "/")
-                FtpServer = WebRequest.Create(ind)
+                indirizzo = indirizzo.Replace("\", "/")
+                FtpServer = WebRequest.Create(indirizzo)
                 FtpServer.Credentials = New NetworkCredential(cred.User, cred.Password)
                 FtpServer.Method = WebRequestMethods.Ftp.GetFileSize
                 FtpServer.KeepAlive = False
