@@ -93,7 +93,7 @@ Public Class SocketClient
     End Property
 #End Region
 
-#Region "Costructor"
+#Region "Constructor"
     ''' <summary>
     ''' Inizializza il socket client per l'utilizzo.
     ''' </summary>
@@ -155,7 +155,7 @@ Public Class SocketClient
                 If m_socket IsNot Nothing And m_socket.Connected Then
                     ' An e_invia client stops after the announcement with "exit2" and leaves the
                     ' socket open for later Invia calls. Only "exit" closes it.
-                    If CInt(m_verso) = 0 Then
+                    If m_verso = e_verso.e_invia Then
                         str_buff = "exit2"
                     Else
                         str_buff = Ricevi()
@@ -188,7 +188,7 @@ Public Class SocketClient
     ''' <returns>True se l'invio è andato a buon fine, false se ci sono stati errori (ex. connessione chiusa).</returns>
     ''' <remarks>Al messaggio viene accodato il carattere '$' affinchè la ricezione dell'informazione sia completa a tutte le estremità.</remarks>
     Public Function Invia(ByVal _messaggio As String) As Boolean
-        Invia = Nothing
+        Invia = False
         Try
             ' '$' is the message terminator, so a message that contains '$' is cut short by the
             ' receiver. ASCII turns non-ASCII characters into '?'. For example, Invia("1_7") sends
@@ -248,7 +248,7 @@ Public Class SocketClient
     End Function
 #End Region
 
-#Region "Close conessione"
+#Region "Close connection"
     ''' <summary>
     ''' Chiude il socket ed esce dalla funzione.
     ''' </summary>
@@ -265,7 +265,7 @@ Public Class SocketClient
     End Sub
 #End Region
 
-#Region "Check Connession"
+#Region "Check connection"
     ''' <summary>
     ''' Verifica lo stato di connessione del socket.
     ''' </summary>

@@ -71,7 +71,7 @@ Public Class SocketServer
                         m_thread(x).Start(x)
                     Next
                     Exit While
-                Catch i As Exception
+                Catch ex As Exception
                     If m_socket_listener IsNot Nothing Then m_socket_listener.Close()
                     Threading.Thread.Sleep(500)
                 End Try
@@ -133,7 +133,7 @@ Public Class SocketServer
                         m_thread(x).Start(x)
                     Next
                     Exit While
-                Catch i As Exception
+                Catch ex As Exception
                     If m_socket_listener IsNot Nothing Then m_socket_listener.Close()
                     Threading.Thread.Sleep(500)
                 End Try
@@ -149,7 +149,6 @@ Public Class SocketServer
             Dim indice_socket As Integer = CInt(Val(sender))
             m_socket_ricevuto(indice_socket) = m_socket_listener.Accept
             Do
-                Dim addr_client As String = (CType(m_socket_ricevuto(indice_socket).RemoteEndPoint, System.Net.IPEndPoint)).Address.ToString
                 cmd_ric = ReceiveStart(indice_socket)
                 ' A client that closed its connection ends this thread only.
                 If Not m_socket_ricevuto(indice_socket).Connected Then Return
@@ -203,16 +202,16 @@ Public Class SocketServer
         End Try
     End Sub
     Public Function ReceiveStart(ind As Integer) As String
-        Dim message As String, data2() As Byte, stringa_ric As String, index As Integer
+        Dim message As String, carattere() As Byte, stringa_ric As String, index As Integer
         Try
             message = Nothing
-            data2 = New Byte(0) {}
+            carattere = New Byte(0) {}
             stringa_ric = ""
             m_socket_ricevuto(ind).ReceiveTimeout = 2000
             ' One byte at a time up to the "$": a message split across reads, or longer than one
             ' read, arrives whole, and a following message stays on the socket for the next call.
-            Do While m_socket_ricevuto(ind).Receive(data2, 0, 1, System.Net.Sockets.SocketFlags.None) > 0
-                stringa_ric &= System.Text.Encoding.ASCII.GetString(data2)
+            Do While m_socket_ricevuto(ind).Receive(carattere, 0, 1, System.Net.Sockets.SocketFlags.None) > 0
+                stringa_ric &= System.Text.Encoding.ASCII.GetString(carattere)
                 index = stringa_ric.IndexOf("$")
                 If index > -1 Then
                     message = stringa_ric.Substring(0, index)

@@ -81,9 +81,9 @@ Public Class SocketServer2
             'evento
             RaiseEvent ev_operazione("Socket di ascolto avviato e connesso")
             'Avvio il thread in ascolto sul socket
-            Dim _tread As New System.Threading.Thread(AddressOf AvviaAscolto)
-            _tread.Name = "Avvia ascolto"
-            _tread.Start()
+            Dim _thread As New System.Threading.Thread(AddressOf AvviaAscolto)
+            _thread.Name = "Avvia ascolto"
+            _thread.Start()
         Catch ex As Exception
             RaiseEvent ev_errore(ex.ToString)
         End Try
@@ -117,13 +117,13 @@ Public Class SocketServer2
                 'Accept the connection
                 _socketlocal = m_socket_listener.Accept()
                 'starto il thread di accept
-                Dim _tread As New System.Threading.Thread(AddressOf StartAccept)
-                _tread.Name = "StartAccept"
-                _tread.Start(_socketlocal)
+                Dim _thread As New System.Threading.Thread(AddressOf StartAccept)
+                _thread.Name = "StartAccept"
+                _thread.Start(_socketlocal)
                 'evento
                 RaiseEvent ev_operazione("Connessione client avviata")
             End While
-        Catch wsa As SocketException
+        Catch ex As SocketException
             'generato a seguito dello stop del socket listener
             RaiseEvent ev_operazione("Chiusura del socket di ascolto")
         Catch ex As Exception
