@@ -535,31 +535,31 @@ Public Class GestioneSlide
 
         Try
 
-            Dim AND_Terminazione As Boolean = False
-            Dim AND_esiste_pg As Boolean
-            Dim AND_sospensione As Boolean = False
+            Dim terminazione As Boolean = False
+            Dim esiste_palinsesto As Boolean
+            Dim sospensione As Boolean = False
             ' Any positive BloccoLicenza value suspends the display.
-            If p_gestore.DatiLicenza.BloccoLicenza > 0 Then AND_sospensione = True
+            If p_gestore.DatiLicenza.BloccoLicenza > 0 Then sospensione = True
 
-            If AND_sospensione Then
+            If sospensione Then
                 'Genero un palinsesto che contiene una slide finta
                 CarDatiSospensione()
                 ' Suspension skips the local files entirely. The generated schedule always has one
                 ' entry, so Cont_slide below is 1.
-                AND_esiste_pg = True
+                esiste_palinsesto = True
             Else
                 'Carico i palinsesti e gli schermi
-                AND_esiste_pg = LeggiSlide()
+                esiste_palinsesto = LeggiSlide()
             End If
 
-            If AND_esiste_pg Then
+            If esiste_palinsesto Then
 
 
                 'Controllo se esistono delle slide
                 Dim Cont_slide As Integer = m_xSch.Descendants("schermo1").Elements("palinsesti").Elements("pal").Elements("rec").Count
                 If Cont_slide > 0 Then
 
-                    AND_Terminazione = False
+                    terminazione = False
 
                     'Avvio il caricamento dei dati
                     CarDatiNome()                               'Nome
@@ -573,17 +573,17 @@ Public Class GestioneSlide
 
                 Else
 
-                    AND_Terminazione = True
+                    terminazione = True
 
                 End If
 
             Else
 
-                AND_Terminazione = True
+                terminazione = True
 
             End If
 
-            If AND_Terminazione Then
+            If terminazione Then
                 ' Modal box, so closing waits for the user to press OK.
                 System.Windows.MessageBox.Show("Nessuna slide presente. IO Promo 3 Viewer verrà terminato.", "Slide non presenti", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Exclamation)
                 p_gestore.Chiusura()
@@ -813,11 +813,11 @@ Public Class GestioneSlide
 
         Try
 
-            Dim AND_att As String = m_xSch.Descendants("schermo1").Elements("esterni").Elements("rss").@att
+            Dim att As String = m_xSch.Descendants("schermo1").Elements("esterni").Elements("rss").@att
             ' A missing att counts as enabled. Val reads only a leading number, so "1x" enables
             ' and any non-numeric text gives 0, which disables.
-            If AND_att Is Nothing Then AND_att = 1 Else AND_att = Val(AND_att)
-            If AND_att = 1 Then m_rss = True Else m_rss = False
+            If att Is Nothing Then att = 1 Else att = Val(att)
+            If att = 1 Then m_rss = True Else m_rss = False
 
         Catch ex As Exception
             Dim errore As New Errori
@@ -1097,24 +1097,24 @@ Public Class GestioneSlide
 
         Try
 
-            Dim AND_esito As Boolean = False
+            Dim esito As Boolean = False
 
-            Dim itMP As String = p_gestore.Percorsi.System & p_gestore.FileArchivi.Pal
-            If IO.File.Exists(itMP) Then
-                m_xPal = XDocument.Load(itMP)
+            Dim percorso_pal As String = p_gestore.Percorsi.System & p_gestore.FileArchivi.Pal
+            If IO.File.Exists(percorso_pal) Then
+                m_xPal = XDocument.Load(percorso_pal)
             End If
 
             'Carica gli schermi
-            Dim itMS As String = p_gestore.Percorsi.System & p_gestore.FileArchivi.Sch
-            If IO.File.Exists(itMS) Then
-                m_xSch = XDocument.Load(itMS)
+            Dim percorso_sch As String = p_gestore.Percorsi.System & p_gestore.FileArchivi.Sch
+            If IO.File.Exists(percorso_sch) Then
+                m_xSch = XDocument.Load(percorso_sch)
             End If
             ' Both documents must be set. A file that is missing leaves the document from an
             ' earlier load or from a suspension in place, so the result can be True with stale
             ' data.
-            If m_xPal IsNot Nothing And m_xSch IsNot Nothing Then AND_esito = True
+            If m_xPal IsNot Nothing And m_xSch IsNot Nothing Then esito = True
 
-            Return AND_esito
+            Return esito
 
         Catch ex As Exception
             Dim errore As New Errori
