@@ -98,7 +98,6 @@ Partial Public Class Meteo
   Public Overloads Sub ApplicaStiliIcone(ByVal _listameteo As GestioneDati.ListMeteo, ByVal _zona As e_zona, ByVal _giorno As e_giorno)
     Dim __nomemetodo As String = System.Reflection.MethodBase.GetCurrentMethod.Name
     Dim __nomecompleto As String = m_nomeclasse & "." & __nomemetodo
-    Dim k As Integer = 0
     Try
       'In caso di allarme
       grdNuvola.Visibility = Windows.Visibility.Hidden
@@ -118,12 +117,10 @@ Partial Public Class Meteo
             Dim tempo As String = valori_meteo(_giorno)
             ' The date label changes only when at least one city in the zone has data.
             CambiaGiorno(_giorno)
-            Dim temp As String = tempo
             ' The style key is "stlImg" plus the upper-cased value. A missing key returns Nothing,
             ' which clears the image style.
-            Dim stile As Style = Me.Resources("stlImg" & temp.ToUpper)
+            Dim stile As Style = Me.Resources("stlImg" & tempo.ToUpper)
             immagine.Style = stile
-            k = n
           End If
         End If
       Next

@@ -133,10 +133,7 @@ Partial Public Class Slide
         Dim m_messaggio_errore As String = m_nomeclasse & "." & m_nome_funzione
         Try
             If imgSlide IsNot Nothing Then
-                Dim bb As BitmapImage = CreaBitmapImage(_source, True, False, False)
-                imgSlide.Source = bb
-                ' Only clears the local variable. imgSlide.Source still holds the bitmap.
-                bb = Nothing
+                imgSlide.Source = CreaBitmapImage(_source, True, False, False)
             End If
         Catch ex As Exception
             Dim objErrori As New Comunicazione.Errori
@@ -149,9 +146,7 @@ Partial Public Class Slide
         Try
 
             If imgSlide IsNot Nothing Then
-                Dim bb As BitmapImage = CreaBitmapImage(_source, True, False, False)
-                imgSlide2.Source = bb
-                bb = Nothing
+                imgSlide2.Source = CreaBitmapImage(_source, True, False, False)
             End If
         Catch ex As Exception
             Dim objErrori As New Comunicazione.Errori

@@ -143,7 +143,7 @@ Public Class AnimazioneInfo
 
         Try
 
-            Dim lempo As Integer = 12
+            Dim tempo As Integer = 12
 
             'Cambio infor
             If m_avanza > m_sequenza.CountElementi() - 1 Then
@@ -156,7 +156,7 @@ Public Class AnimazioneInfo
 
             m_avanza += 1
 
-            Return lempo
+            Return tempo
 
         Catch ex As Exception
             Dim er As New Comunicazione.Errori

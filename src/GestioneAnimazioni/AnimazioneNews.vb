@@ -119,8 +119,7 @@ Public Class AnimazioneNews
         Dim NomeMetodo As String = m_nomeclasse & "." & MetodoCorrente
 
         Try
-            Dim attesa1 As Integer = p_gestore.GestioneSlide.NewsTempo
-            attesa.Interval = New TimeSpan(0, 0, 0, attesa1)
+            attesa.Interval = New TimeSpan(0, 0, 0, p_gestore.GestioneSlide.NewsTempo)
             m_news.NavigaSito(m_link)
             ' The timer starts only after navigation is requested, so the hold time counts from
             ' then.

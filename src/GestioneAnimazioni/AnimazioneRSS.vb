@@ -164,7 +164,7 @@ Namespace GestioneAnimazioni
             Dim NomeMetodo As String = m_nomeclasse & "." & MetodoCorrente
 
             Try
-                Dim lempo As Integer = 10
+                Dim tempo As Integer = 10
 
                 ' The index is wrapped here rather than after the increment, so m_avanza can sit
                 ' one past the end between calls.
@@ -211,7 +211,7 @@ Namespace GestioneAnimazioni
                 ' again rather than skipped.
                 m_avanza += 1
 
-                Return lempo
+                Return tempo
 
             Catch ex As Exception
                 Dim er As New Comunicazione.Errori
@@ -289,7 +289,7 @@ Namespace GestioneAnimazioni
 
             Try
 
-                Dim lempo As Integer = 10
+                Dim tempo As Integer = 10
 
                 'Cambio infor
                 If m_avanza > m_sequenza.Length - 1 Then
@@ -299,7 +299,7 @@ Namespace GestioneAnimazioni
                 p_gestore.GestInterfacce.RSS.CambiaNotizia(ctesto)
                 m_avanza += 1
 
-                Return lempo
+                Return tempo
 
             Catch ex As Exception
                 Dim er As New Comunicazione.Errori

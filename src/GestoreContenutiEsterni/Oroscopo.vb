@@ -120,9 +120,9 @@ Public Class Oroscopo
                     Dim t As String = e._titolo
                     Dim d As String = e._descrizione
                     tx = d
-                    ' A missing description reaches TrogliLink as Nothing and is stored as
+                    ' A missing description reaches TogliLink as Nothing and is stored as
                     ' Nothing.
-                    tx = TrogliLink(tx)
+                    tx = TogliLink(tx)
                     ' Aggiunge la coppia alla lista dell'oroscopo
                     m_lista_oroscopo.Add(t, tx)
 
@@ -218,13 +218,13 @@ Public Class Oroscopo
     ''' ***************************************************************
     ''' TOGLIE IL LINK ALL'OROSCOPO CHE RICEVE
     ''' ***************************************************************
-    Public Function TrogliLink(ByVal tx As String) As String
+    Public Function TogliLink(ByVal tx As String) As String
         Dim nomeprocedura As String = System.Reflection.MethodBase.GetCurrentMethod.Name
         Dim nomef As String = m_nomeclasse & "." & nomeprocedura
 
 
         Try
-            TrogliLink = tx
+            TogliLink = tx
 
             ' Controlla se la stringa contiene <a href
             Dim ricerca As String = "<a href"
@@ -235,10 +235,10 @@ Public Class Oroscopo
             If x > -1 Then
                 ' For "Buona giornata <a href..." x is 15, and the result is the 15 characters
                 ' before the link.
-                TrogliLink = tx.Substring(0, x)
+                TogliLink = tx.Substring(0, x)
             End If
 
-            Return TrogliLink
+            Return TogliLink
         Catch ex As Exception
             ' A Nothing argument also ends here and comes back as Nothing.
             Dim mierr As New Errori

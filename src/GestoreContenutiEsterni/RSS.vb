@@ -102,7 +102,7 @@ Namespace GestoreContenutiEsterni
                         title = title.Replace("| Video", "").Replace("| Immagini", "").Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
                         descr = descr.Replace("| Video", "").Replace("| Immagini", "").Trim.Replace("|", ". ").Replace(Chr(160), " ").Replace("  ", " ")
                         Dim nomefonte As String = m_nomefonte(_fonte)
-                        Dim dataura As String = (From nodi As XElement In doc.Descendants(XName.Get("rss")).Elements(XName.Get("channel")).Elements(XName.Get("item")) Select nodi.Elements(XName.Get("pubDate"))).ElementAtOrDefault(n).Value
+                        Dim data_pubblicazione As String = (From nodi As XElement In doc.Descendants(XName.Get("rss")).Elements(XName.Get("channel")).Elements(XName.Get("item")) Select nodi.Elements(XName.Get("pubDate"))).ElementAtOrDefault(n).Value
                         'salvo la notizia
                         Dim ritorno As String
                         ' RigaRSS 0 keeps title and description on one line joined by " - ". Any
@@ -115,7 +115,7 @@ Namespace GestoreContenutiEsterni
                         End If
                         ' Result shape: "Title - Descr <RS>(Fonte)<RS>^", where RS is Chr(30),
                         ' which frames the source name, and "^" closes each news item.
-                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}){5}^{6}", dataura, title, ritorno, descr, nomefonte, Chr(30), "")
+                        Dim notizia As String = String.Format("{1}{2}{3} {5}({4}){5}^{6}", data_pubblicazione, title, ritorno, descr, nomefonte, Chr(30), "")
                         notizia = notizia.Replace(vbLf, " ").Replace(vbTab, " ")
                         ' Triple spaces go first, then doubles, so a run of three becomes one
                         ' space.
