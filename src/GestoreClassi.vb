@@ -293,17 +293,17 @@ Public Class GestoreClassi
             ' every 500 ms.
             delay.Stop()
 
-            Dim fin_i_mon As Boolean = False
+            Dim secondo_schermo As Boolean = False
             ' Only PosizioneFinestra = 2 targets the second monitor. Value 1 places the window at
             ' 0,0 on the primary screen; value 2 places it one unit past the primary width, e.g. x
             ' = 1921 when the primary is 1920 wide. Other values raise no position event.
             If m_imp.PosizioneFinestra = 2 Then
-                fin_i_mon = True
+                secondo_schermo = True
             End If
             ' The current resolution is archived before it is changed, so the value kept is the
             ' starting one.
             m_iniz.ArchiviaRisoluzione()
-            m_iniz.CambiaRisoluzione(fin_i_mon)
+            m_iniz.CambiaRisoluzione(secondo_schermo)
 
             If m_imp.PosizioneFinestra = 1 Then
                 RaiseEvent ev_Posizione(0, 0, False)
@@ -853,12 +853,12 @@ Public Class GestoreClassi
         Dim nc As String = m_nomeclasse + "." + mn
 
         Try
-            Dim l_app As Double = Generale.p_gestore.Globali.LarghezzaPartenza
-            Dim a_app As Double = Generale.p_gestore.Globali.AltezzaPartenza
+            Dim larghezza As Double = Generale.p_gestore.Globali.LarghezzaPartenza
+            Dim altezza As Double = Generale.p_gestore.Globali.AltezzaPartenza
             Dim g_hard As New GestioneHardware
             ' CInt rounds to the nearest integer with halves going to even, e.g. 1366.5 becomes
             ' 1366.
-            g_hard.CambiaRisoluzione(CInt(l_app), CInt(a_app))
+            g_hard.CambiaRisoluzione(CInt(larghezza), CInt(altezza))
         Catch ex As Exception
             Dim err As New Comunicazione.Errori
             err.RegistraErrore(ex.ToString, nc)
