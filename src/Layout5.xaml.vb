@@ -112,11 +112,11 @@ Public Class Layout5
 
         Try
             ' svuota i contenuti
-            Dim aggetti() As Object = {m_slide, m_news, m_meteo, m_oroscopo, m_video}
-            For i As Integer = 0 To aggetti.Length - 1
-                If Not (aggetti(i) Is Nothing) Then
-                    aggetti(i).Dispose()
-                    aggetti(i) = Nothing
+            Dim oggetti() As Object = {m_slide, m_news, m_meteo, m_oroscopo, m_video}
+            For i As Integer = 0 To oggetti.Length - 1
+                If Not (oggetti(i) Is Nothing) Then
+                    oggetti(i).Dispose()
+                    oggetti(i) = Nothing
                 End If
             Next
             m_slide = Nothing : m_news = Nothing : m_meteo = Nothing : m_oroscopo = Nothing : m_video = Nothing

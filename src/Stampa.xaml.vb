@@ -42,10 +42,10 @@ Public Class Stampa
         Dim real_h As Double = gr.ActualHeight
         Dim real_w As Double = gr.ActualWidth
 
-        Dim thumbViewBitMap As New RenderTargetBitmap(Convert.ToInt32(Math.Truncate(w)), Convert.ToInt32(Math.Truncate(h)), 96, 96, PixelFormats.[Default])
-        thumbViewBitMap.Render(gr)
+        Dim renderBitmap As New RenderTargetBitmap(Convert.ToInt32(Math.Truncate(w)), Convert.ToInt32(Math.Truncate(h)), 96, 96, PixelFormats.[Default])
+        renderBitmap.Render(gr)
 
-        Dim textureBrush As New ImageBrush(BitmapFrame.Create(thumbViewBitMap))
+        Dim textureBrush As New ImageBrush(BitmapFrame.Create(renderBitmap))
 
         Dim highResRTB As New RenderTargetBitmap(Convert.ToInt32(Math.Truncate(w)), Convert.ToInt32(Math.Truncate(h)), _dpi, _dpi, PixelFormats.[Default])
         Dim dv As New DrawingVisual()
@@ -61,16 +61,16 @@ Public Class Stampa
 
         highResRTB.Render(dv)
 
-        Dim threeDChartBitmap As New FormatConvertedBitmap()
-        threeDChartBitmap.BeginInit()
-        threeDChartBitmap.Source = highResRTB
+        Dim rgbBitmap As New FormatConvertedBitmap()
+        rgbBitmap.BeginInit()
+        rgbBitmap.Source = highResRTB
         ' JPEG has no alpha channel, so the bitmap is converted to Rgb24 and any transparency is
         ' lost.
-        threeDChartBitmap.DestinationFormat = PixelFormats.Rgb24
-        threeDChartBitmap.EndInit()
+        rgbBitmap.DestinationFormat = PixelFormats.Rgb24
+        rgbBitmap.EndInit()
 
         Dim encoder As BitmapEncoder = New JpegBitmapEncoder()
-        encoder.Frames.Add(BitmapFrame.Create(threeDChartBitmap))
+        encoder.Frames.Add(BitmapFrame.Create(rgbBitmap))
 
 
         ' FileMode.Create overwrites an existing file.
@@ -78,7 +78,7 @@ Public Class Stampa
             encoder.Save(stm)
         End Using
 
-        thumbViewBitMap.Clear()
+        renderBitmap.Clear()
         highResRTB.Clear()
 
         gr.LayoutTransform = tr
@@ -92,25 +92,25 @@ Public Class Stampa
     ''' width of 2234 holds about 715 units of gr.
     ''' </summary>
     Public Sub SalvaStampa2(ByVal gr As Object, ByVal perc As String, ByVal w As Integer, ByVal h As Integer)
-        Dim thumbViewBitMap As New RenderTargetBitmap(Convert.ToInt32(Math.Truncate(w)), Convert.ToInt32(Math.Truncate(h)), 300, 300, _
+        Dim renderBitmap As New RenderTargetBitmap(Convert.ToInt32(Math.Truncate(w)), Convert.ToInt32(Math.Truncate(h)), 300, 300, _
         PixelFormats.[Default])
-        thumbViewBitMap.Render(gr)
+        renderBitmap.Render(gr)
 
-        Dim threeDChartBitmap As New FormatConvertedBitmap()
-        threeDChartBitmap.BeginInit()
-        threeDChartBitmap.Source = thumbViewBitMap
-        threeDChartBitmap.DestinationFormat = PixelFormats.Rgb24
-        threeDChartBitmap.EndInit()
+        Dim rgbBitmap As New FormatConvertedBitmap()
+        rgbBitmap.BeginInit()
+        rgbBitmap.Source = renderBitmap
+        rgbBitmap.DestinationFormat = PixelFormats.Rgb24
+        rgbBitmap.EndInit()
 
         Dim encoder As BitmapEncoder = New JpegBitmapEncoder()
-        encoder.Frames.Add(BitmapFrame.Create(threeDChartBitmap))
+        encoder.Frames.Add(BitmapFrame.Create(rgbBitmap))
 
 
         Using stm As Stream = New FileStream(perc, FileMode.Create, FileAccess.Write, FileShare.Write)
             encoder.Save(stm)
         End Using
 
-        thumbViewBitMap.Clear()
+        renderBitmap.Clear()
         gr.UpdateLayout()
         GC.Collect()
 
