@@ -167,9 +167,7 @@ Public Class Web
                             RaiseEvent ev_avanza(max, byte_trasf)
                         End If
                     Loop
-                    F_Download.Close()
                     stream_risposta.Close()
-                    Risposta.Close()
 
                     completato = True
                 Catch ex As Exception
@@ -184,7 +182,8 @@ Public Class Web
                         completato = False
                     End If
                 Finally
-                    ' A failed attempt releases the local file and the reply before the next one.
+                    ' Every attempt releases the local file and the reply here, before a retry or
+                    ' the return.
                     If F_Download IsNot Nothing Then F_Download.Close()
                     If Risposta IsNot Nothing Then Risposta.Close()
                 End Try
